@@ -1,0 +1,50 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents barExit As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents TemplateFileName As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents TemplateImageIndex As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents TemplateIsBaslerIED As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents dgvSubscribedGooseDestination As DevExpress.XtraGrid.GridControl
+    Friend WithEvents gvSubscribedGooseDestinationView As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents lcSubscribedSource As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lcSubscribedMappedTo As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents TemplateEditable As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents uiSubnet As DevExpress.XtraEditors.TextEdit
+    Friend WithEvents lciDeviceInfoSubnetMask As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lcDeviceInfo As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents lcDeviceInfoIEDProperties As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents LayoutControlItem7 As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents txtLog As System.Windows.Forms.RichTextBox
+    Friend WithEvents uiDefaultLayout As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents uiCommMenu As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents dgvDatasetDetails As DevExpress.XtraGrid.GridControl
+    Friend WithEvents gvDatasetDetails As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents TemplateMultipleTemplates As DevExpress.XtraTreeList.Columns.TreeListColumn
+    Friend WithEvents SplitterItem2 As DevExpress.XtraLayout.SplitterItem
+    Friend WithEvents uiHelp As DevExpress.XtraBars.BarSubItem
+    Friend WithEvents barAbout As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents pnlModifyPublishedGoose As System.Windows.Forms.Panel
+    Friend WithEvents btnAddPublishedGoose As System.Windows.Forms.Button
+    Friend WithEvents btnRemovePublishedGoose As System.Windows.Forms.Button
+    Friend WithEvents uiDownloadCID As DevExpress.XtraBars.BarButtonItem
+    Friend WithEvents dgvFCDA As DevExpress.XtraGrid.GridControl
+    Friend WithEvents gvFCDA As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents dgvDataset As DevExpress.XtraGrid.GridControl
+    Friend WithEvents gvDataset As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents pnlAddRemoveDataset As System.Windows.Forms.Panel
+    Friend WithEvents btnRemoveDataset As System.Windows.Forms.Button
+    Friend WithEvents btnAddDataset As System.Windows.Forms.Button
+    Friend WithEvents SplitterItem3 As DevExpress.XtraLayout.SplitterItem
+    Friend WithEvents LayoutControlItem11 As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents LayoutControlGroup2 As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents lcDatasetDetails As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lcPublishedGoose As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents lcAddRemovePublishedGoose As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents pnlAddRemoveSubcribedGoose As System.Windows.Forms.Panel
+    Friend WithEvents btnAddGooseSubscribe As System.Windows.Forms.Button
+    Friend WithEvents lcAddRemoveSubscribedGoose As DevExpress.XtraLayout.LayoutControlItem
+    Friend WithEvents btnRemoveGooseSubscribe As System.Windows.Forms.Button
+    Friend WithEvents tabReportControl As DevExpress.XtraLayout.LayoutControlGroup
+    Friend WithEvents dgvReportControls As DevExpress.XtraGrid.GridControl
+End Class
