@@ -14,7 +14,6 @@ using Basler.TracerX;
 using LibUsbDotNet;
 using LibUsbDotNet.DeviceNotify;
 using LibUsbDotNet.Main;
-using NET;
 using Basler;
 
 namespace Basler.Communication

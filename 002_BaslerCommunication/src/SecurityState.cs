@@ -9,7 +9,7 @@ namespace Basler.Communication
         /// <summary>
         /// if no security
         /// </summary>
-        Success = 0x00000000,
+        Secure = 0x00000000,
 
         /// <summary>
         /// Server name mismatch

@@ -14,6 +14,7 @@ namespace USBIOCOMInterOp
         USB_StringDescriptorType = 3,
         USB_InterfaceDescriptorType = 4,
         USB_EndpointDescriptorType = 5,
+        USBIO_DEVICE_TYPE_ENDPOINT = USB_EndpointDescriptorType,
         USB_HID_DescriptorType = 0x21
     }
 
@@ -35,6 +36,28 @@ namespace USBIOCOMInterOp
         USBIOCOM_DevicePowerStateD1 = 1,
         USBIOCOM_DevicePowerStateD2 = 2,
         USBIOCOM_DevicePowerStateD3 = 3
+    }
+    /// <summary>
+    /// Status codes of the driver's calls; the numbers are those of the stand-in server in stubs/BEUSBIOCOM.
+    /// </summary>
+    public enum USBIOCOM_ERR_CODES
+    {
+        USBIOERR_SUCCESS = 0,
+        USBIOERR_DEVICENOTFOUND = 1,
+        USBIOERR_DEVICENOTOPEN = 2,
+        USBIOERR_DEVICEINUSE = 3,
+        USBIOERR_BADSTATE = 4
+    }
+
+    /// <summary>
+    /// The recipient of a standard request, as the USB setup packet numbers it.
+    /// </summary>
+    public enum USBIOCOM_REQUEST_RECIPIENT
+    {
+        USBIOCOM_RecipientDevice = 0,
+        USBIOCOM_RecipientInterface = 1,
+        USBIOCOM_RecipientEndpoint = 2,
+        USBIOCOM_RecipientOther = 3
     }
     #endregion Enums from USBIOCOM.idl
 
@@ -206,6 +229,33 @@ namespace USBIOCOMInterOp
         [DispId(59)]
         void ReleaseDevice(out int Status);
 
+    }
+
+    public delegate void _IUSBIOInterfaceEvents3_ReadCompleteEventHandler(object Obj);
+    public delegate void _IUSBIOInterfaceEvents3_WriteCompleteEventHandler(object Obj);
+    public delegate void _IUSBIOInterfaceEvents3_WriteStatusAvailableEventHandler(object Obj);
+    public delegate void _IUSBIOInterfaceEvents3_PnPAddNotificationEventHandler(object Obj);
+    public delegate void _IUSBIOInterfaceEvents3_PnPRemoveNotificationEventHandler(object Obj);
+
+    /// <summary>
+    /// The driver's events (source interface of the co-class); its type library GUID is not in the code.
+    /// </summary>
+    [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
+    public interface _IUSBIOInterfaceEvents3
+    {
+        [DispId(1)] void ReadComplete(object Obj);
+        [DispId(2)] void WriteComplete(object Obj);
+        [DispId(3)] void WriteStatusAvailable(object Obj);
+        [DispId(4)] void PnPAddNotification(object Obj);
+        [DispId(5)] void PnPRemoveNotification(object Obj);
+    }
+
+    /// <summary>
+    /// The driver's co-class. Created as its COM server; with no COM here the stand-in server
+    /// (stubs/BEUSBIOCOM) serves it.
+    /// </summary>
+    public class USBIOInterface3Class : System.Com.BaslerElectric.BEUSBIOCOM.USBIOInterface3
+    {
     }
 
     /// <summary>

@@ -419,7 +419,7 @@ namespace Basler.Communication.BinaryProtocol
         /// <param name="TransactionID">Transaction ID to send.</param>
         /// <param name="timeout">Timeout to apply to this request, If null the class instance timeout will be applied.</param>
         /// <returns></returns>
-        internal BinaryPacket SendData(Commands Command, CommandHeader.RequestFlags RequestFlags, List<KeyValuePair> kvps, ushort TransactionID, TimeSpan? timeout)
+        internal BinaryPacket SendData(Commands Command, CommandHeader.RequestFlags RequestFlags, List<KeyValuePair> kvps, ushort TransactionID, TimeSpan? timeout = null)
         {
             using (log.VerboseCall("SendData"))
             {
@@ -1625,7 +1625,7 @@ namespace Basler.Communication.BinaryProtocol
                         {
                             if (packet.Contains(KVPs[i].Key) == true)
                             {
-                                if (packet[KVPs[i].Key].ErrorCode != (int)KeyErrorCode.None)
+                                if (packet[KVPs[i].Key].ErrorCode != (int)ErrorCodes.SUCCESS)
                                 {
                                     errorCodes.Add(packet[KVPs[i].Key].ErrorCode);
                                 }
@@ -1708,7 +1708,7 @@ namespace Basler.Communication.BinaryProtocol
                         {
                             if (packet.Contains(KVPs[i].Key) == true)
                             {
-                                if (packet[KVPs[i].Key].ErrorCode != (int)KeyErrorCode.None)
+                                if (packet[KVPs[i].Key].ErrorCode != (int)ErrorCodes.SUCCESS)
                                 {
                                     errorCodes.Add(packet[KVPs[i].Key].ErrorCode);
                                 }
@@ -1788,7 +1788,7 @@ namespace Basler.Communication.BinaryProtocol
                         {
                             if (packet.Contains(KVPs[i].Key) == true)
                             {
-                                if (packet[KVPs[i].Key].ErrorCode != (int)KeyErrorCode.None)
+                                if (packet[KVPs[i].Key].ErrorCode != (int)ErrorCodes.SUCCESS)
                                 {
                                     errorCodes.Add(packet[KVPs[i].Key].ErrorCode);
                                 }

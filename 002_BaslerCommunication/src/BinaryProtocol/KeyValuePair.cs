@@ -79,7 +79,7 @@ namespace Basler.Communication.BinaryProtocol
         /// <param name="Value">The value for the KVP</param>
         /// <param name="Options"></param>
         /// <param name="ErrorCode"></param>
-        public KeyValuePair(uint Key, byte[] Value, KvpOptions Options = null, int ErrorCode = int.MinValue)
+        public KeyValuePair(uint Key, byte[] Value = null, KvpOptions Options = null, int ErrorCode = int.MinValue)
         {
             this.Key = Key;
             this.Value = Value;
