@@ -11,6 +11,7 @@ Public Module ArrayExtensions
 	''' <param name="arr">The array.</param>
 	''' <param name="item">The item to add.</param>
 	''' <returns>The item that was added.</returns>
+	<System.Runtime.CompilerServices.Extension()>
 	Public Function Add(Of T)(ByRef arr As T(), ByVal item As T) As T
 		' The stored item is a deep clone, so later changes to the caller's item do not reach
 		' the array. T must be serializable.
@@ -32,6 +33,7 @@ Public Module ArrayExtensions
 	''' <param name="index">The index to insert at.</param>
 	''' <param name="item">The item to insert.</param>
 	''' <returns>The item that was inserted.</returns>
+	<System.Runtime.CompilerServices.Extension()>
 	Public Function InsertAt(Of T)(ByRef arr As T(), ByVal index As Integer, ByVal item As T) As T
 		If index < 0 OrElse index > arr.Length Then
 			Throw New ArgumentOutOfRangeException(String.Format("Index must be from {0} to {1}.", 0, arr.Length))
@@ -55,6 +57,7 @@ Public Module ArrayExtensions
 	''' </summary>
 	''' <param name="arr">The array.</param>
 	''' <param name="index">The index to remove at.</param>
+	<System.Runtime.CompilerServices.Extension()>
 	Public Sub RemoveAt(Of T)(ByRef arr As T(), ByVal index As Integer)
 		If index < 0 OrElse index > arr.Length - 1 Then
 			Throw New ArgumentOutOfRangeException(String.Format("Index must be from {0} to {1}.", 0, arr.Length - 1))

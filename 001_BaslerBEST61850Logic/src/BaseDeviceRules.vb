@@ -164,7 +164,7 @@ Public MustInherit Class BaseDeviceRules
     Public Sub UpdateBEST61850CCVersion(scl As SCL) Implements IDeviceRules.UpdateBEST61850CCVersion
         ' Only IED(0) is touched. Its private data is read, one value is changed, and the
         ' result is written back over Private(0). Any further Private entries are left alone.
-        Dim ver As New BEST61850.BEST61850PrivateDataBuilder
+        Dim ver As New BEST61850PrivateDataBuilder
         Dim pd As BEST61850PrivateData
         pd = ver.GetBEST61850PrivateData(scl.IED(0), True)
 
@@ -184,7 +184,7 @@ Public MustInherit Class BaseDeviceRules
     ''' <param name="scl">SCL file from the Rules Library</param>
     ''' <param name="templateVersion">New ICD Template Version</param>
     Public Sub UpdateIEDPrivateSection(scl As SCL, templateVersion As String) Implements IDeviceRules.UpdateIEDPrivateSection
-        Dim ver As New BEST61850.BEST61850PrivateDataBuilder
+        Dim ver As New BEST61850PrivateDataBuilder
         Dim pd As BEST61850PrivateData
         pd = ver.GetBEST61850PrivateData(scl.IED(0), True)
 
@@ -195,7 +195,7 @@ Public MustInherit Class BaseDeviceRules
     End Sub
 
     Public Sub UpdateIEDPrivateSection(scl As SCL, deviceName As String, styleNumber As String, templateName As String, templateVersion As String) Implements IDeviceRules.UpdateIEDPrivateSection
-        Dim ver As New BEST61850.BEST61850PrivateDataBuilder
+        Dim ver As New BEST61850PrivateDataBuilder
         Dim pd As BEST61850PrivateData
         pd = ver.GetBEST61850PrivateData(scl.IED(0), True)
 

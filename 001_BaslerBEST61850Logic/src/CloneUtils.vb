@@ -12,6 +12,7 @@ Public Module CloneUtils
 	''' </summary>
 	''' <param name="source">The source object to be cloned.</param>
 	''' <returns>A deep clone of the specified source object.</returns>
+	<System.Runtime.CompilerServices.Extension()>
 	Public Function Clone(Of T)(ByVal source As T) As T
 		' Checked before the null test, so a non-serializable T throws even for Nothing.
 		If Not GetType(T).IsSerializable Then

@@ -7,4 +7,13 @@ Public Enum LEDIcons
     Yellow
     Red
     NonBaslerLogo
+    ' Names the shell uses: None (an SCD node) shows the logo, Blue a non-Basler IED.
+    None = BaslerLogo
+    GreenLED = Green
+    Good = Green
+    RedLED = Red
+    SingleYellow = Yellow
+    NeedsUpload = Yellow
+    Modified = Yellow
+    Blue = NonBaslerLogo
 End Enum

@@ -12,11 +12,6 @@ Imports Basler.Utilities
 
 Partial Public Class SCLManager
 
-    Private Property _sclSerializer As XmlSerializer
-    Private Property _cidValidation As CIDValidation
-    Private Property _db As Best61850DB
-    Private Property _privateBuilder As BEST61850PrivateDataBuilder
-
     ''' <summary>
     ''' Adds the Goose Subscription to the specified cid.
     ''' </summary>
@@ -539,14 +534,14 @@ Partial Public Class SCLManager
         If scdName Is Nothing Then
             For Each CIDobj As tCID In _cidList.CID
                 If cidNameList.ContainsIED(CIDobj.SCL.IED(0).name) Then
-                    cidNameList.Item(CIDobj.SCL.IED(0).name).DisplayName = CIDobj.Name
+                    cidNameList(CIDobj.SCL.IED(0).name).DisplayName = CIDobj.Name
                 End If
             Next
         Else
             If _scdList.Contains(scdName) Then
                 For Each cid In _scdList(scdName).CIDs.CID
                     If cidNameList.ContainsIED(cid.SCL.IED(0).name) Then
-                        cidNameList.Item(cid.SCL.IED(0).name).DisplayName = cid.Name
+                        cidNameList(cid.SCL.IED(0).name).DisplayName = cid.Name
                     End If
                 Next
             End If

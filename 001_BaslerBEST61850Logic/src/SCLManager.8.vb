@@ -369,11 +369,28 @@ Partial Public Class SCLManager
 
         Workspace
         Template
+        ' Names the shell uses for the same two kinds.
+        WorkspaceIED = Workspace
+        BaslerICD = Workspace
+        Basler = Workspace
+        SCLIED = Workspace
+        TestIED = Workspace
+        TemplateIED = Template
+        UserCIDTemplates = Template
     End Enum
 
     Public Enum TemplateType
         Basler
         User
+        ' Names the shell uses: Template is a Basler template, Instance a user template; the rest
+        ' mark IEDs that are no template (workspace or device), where the template type is not read.
+        Template = Basler
+        Instance = User
+        None
+        NotSet = None
+        NoTemplate = None
+        Workspace = None
+        Device = None
     End Enum
 
     Friend Structure SubNetworkAddress
