@@ -368,7 +368,7 @@ Public Class Comm
                     Dim message As New Text.StringBuilder
                     message.AppendFormat("Device security validation failed for the following reasons")
                     message.AppendLine()
-                    If state.HasFlag(SecurityState.InternallySignedCertNameMismatch) Then
+                    If state.HasFlag(SecurityState.NameMismatch) Then
                         message.AppendFormat("{0}: {1}{2}", "Name Mismatch", "The hostname provided in connection string does not match the remote host name.", Environment.NewLine)
                     End If
                     If state.HasFlag(SecurityState.NoCertificate) Then
@@ -377,7 +377,7 @@ Public Class Comm
                     If state.HasFlag(SecurityState.ChainValidationFailed) Then
                         message.AppendFormat("{0}: {1}{2}", "Chain Validation Failed", "The remote host certificate cannot be valdiated against an authority.", Environment.NewLine)
                     End If
-                    If state.HasFlag(SecurityState.CertExpired) Then
+                    If state.HasFlag(SecurityState.CertifcateExpired) Then
                         message.AppendFormat("{0}: {1}{2}", "Certificate Expired", "The certificate or one in the certificate chain is expired.", Environment.NewLine)
                     End If
                     If state.HasFlag(SecurityState.InvalidSignature) Then
@@ -725,7 +725,7 @@ Public Class Comm
                         Case CommandPacket.Commands.Edit '0xE3
 
                             Dim registersToWrite(.KVPairs.Length - 1) As UInteger
-                            Dim valuesToWrite(.KVPairs.Length - 1) As Byte()
+                            Dim valuesToWrite(.KVPairs.Length - 1)() As Byte
                             For i As Integer = 0 To (.KVPairs.Length - 1)
                                 registersToWrite(i) = CUInt(.KVPairs(i).Key)
                                 If .KVPairs(i).DataIsByteArray = True Then
@@ -854,7 +854,7 @@ Public Class Comm
                                     ElseIf .Command = CommandPacket.Commands.MeterPacketHiMed Then
                                         metering = conn.ReadMetering(Commands.MeterPacketHiMed, New TimeSpan?(TimeSpan.FromMilliseconds(tmpTimeout)))
                                     Else
-                                        metering = conn.ReadMetering(Commands.MeterPacketHiLow, New TimeSpan?(TimeSpan.FromMilliseconds(tmpTimeout)))
+                                        metering = conn.ReadMetering(Commands.MeterPacketHiMedLow, New TimeSpan?(TimeSpan.FromMilliseconds(tmpTimeout)))
                                     End If
 
                                     ReDim .KVPairs(metering.Count - 1)

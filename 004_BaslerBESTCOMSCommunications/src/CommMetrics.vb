@@ -42,6 +42,16 @@ Public Class CommMetrics
     SerialFraming_ReadUntilSize
     SerialFraming_WriteFrame
     HighLevelResetRequested
+    ' The names the program (003) uses; Open and Closed have no other name.
+    eCommStateOpen
+    eCommStateClosed
+    eCommStateInitializing = InitializingConnection
+    eCommStateConnecting = Connecting
+    eCommStateConnected = Connected
+    eCommStateDisconnecting = Disconnecting
+    eCommStateDisconnected = Disconnected
+    eCommStateReinitializing = ResettingDevice
+    eCommStateError = ErrorOccurred
   End Enum
 
 

@@ -150,6 +150,12 @@ Public Interface IConnection
         USB = 2
         SerialRS232 = 4
         Modem = 8
+        ' Other names callers use for the same methods.
+        TcpIp = Ethernet
+        CDCEthernet = Ethernet
+        LocalUsbViaSerial = USB
+        LocalSerial = SerialRS232
+        Serial = SerialRS232
 
     End Enum
 

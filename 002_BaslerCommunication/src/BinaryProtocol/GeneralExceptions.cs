@@ -16,7 +16,9 @@ namespace Basler.Communication.BinaryProtocol
         {
             ConnectionInUse,
             Unknown,
-            Timeout
+            Timeout,
+            /// <summary>The name 004 gives a serial connect that times out (the device answers at another baud rate).</summary>
+            SerialPortBaudrateMismatch = Timeout
         }
 
         public ConnectionException(Reason ExceptionReason)
