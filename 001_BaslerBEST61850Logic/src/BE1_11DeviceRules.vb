@@ -276,7 +276,7 @@ Public Class BE1_11DeviceRules
 
             'version 4 -> version 3
             'Remove Deadbands for Sequence Volts and Current (do this for both MSQI's and both 1st and 2nd deadbands)
-            If convertToVersion <= 4 AndAlso convertFromVersion >= 4 Then
+            If convertToVersion <= 3 AndAlso convertFromVersion >= 4 Then
                 successful = successful AndAlso RemoveDeadbandToLogicNode(template, "MSQI", 1, "SeqA", "c1")
                 successful = successful AndAlso RemoveDeadbandToLogicNode(template, "MSQI", 1, "SeqA", "c2")
                 successful = successful AndAlso RemoveDeadbandToLogicNode(template, "MSQI", 1, "SeqA", "c3")
