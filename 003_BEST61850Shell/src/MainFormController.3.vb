@@ -23,19 +23,6 @@ Partial Public Class MainFormController
 #Region "Public Properties"
 
 
-    Private Property _commManager As CommServiceManager
-
-    Public Property InDevMode As Boolean
-
-    Private Property _sclManager As SCLManager
-
-    Public ReadOnly Property SCLManager() As SCLManager
-        Get
-            Return _sclManager
-        End Get
-    End Property
-
-    Public Property WorkspaceChanged As Boolean
 
 #End Region
 

@@ -195,7 +195,7 @@ Partial Public Class MainFormController
     ' show a popup dialog if enabled
     If ShowError Then
       ' This blocks the UI-thread call until the user closes the box.
-      MessageBox.Show(Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+      Windows.Forms.MessageBox.Show(Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
     Else
       ' This counter only increases when popups are off, and nothing here resets it.
       SuppressedErrorCount += 1
@@ -283,7 +283,7 @@ Partial Public Class MainFormController
       _mainForm.BeginInvoke(New AddDevMessageDelegate(AddressOf ShowMessageBox), message)
     Else
       ' The title reads "BEST61850™ Error".
-      MessageBox.Show(message, String.Format("{0} Error", "BEST61850™"), MessageBoxButtons.OK, MessageBoxIcon.Error)
+      Windows.Forms.MessageBox.Show(message, String.Format("{0} Error", "BEST61850™"), MessageBoxButtons.OK, MessageBoxIcon.Error)
     End If
   End Sub
 

@@ -542,7 +542,7 @@ Partial Public Class MainFormController
                 Dim OldCIDName As String = saveNode.GetValue(0).ToString()
                 Dim NewCIDName As String = _sclManager.GetNewCIDTemplateName(OldCIDName)
 
-                If ValidateCID(saveNode, OldCIDName, SCDName) = ValidateCIDResult.NoErrors Then
+                If ValidateCID(saveNode, OldCIDName, SCDName) = Validated.Yes Then
                     If _sclManager.SaveCIDTemplate(OldCIDName, NewCIDName, Convert.ToBoolean(saveNode.GetValue(2)), True, SCDName, Nothing) Then
                         UpdateCIDIcon(saveNode, LEDIcons.Yellow)
 

@@ -516,7 +516,7 @@ Public Class SubscribedGoose
             End If
 
             If boxWithoutItem.Length > 0 Then
-                MessageBox.Show($"{boxWithoutItem} cannot be blank.", "Missing Field", MessageBoxButtons.OK)
+                Windows.Forms.MessageBox.Show($"{boxWithoutItem} cannot be blank.", "Missing Field", MessageBoxButtons.OK)
                 ' The Add button has DialogResult OK, so resetting it to None keeps the dialog
                 ' open after a validation or add failure.
                 DialogResult = System.Windows.Forms.DialogResult.None
