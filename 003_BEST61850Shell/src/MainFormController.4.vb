@@ -131,7 +131,7 @@ Partial Public Class MainFormController
                     & "that are different in the device to match those in the CID you are trying to upload?  " _
                     & "Note: This will require Admin access.", Global.Microsoft.VisualBasic.vbCrLf)
                     Dim response = CustomMessageBoxController.ShowMessage(_mainForm, message, "The following network settings are different:" _
-                    & Global.Microsoft.VisualBasic.vbCrLf, "Network Settings Are Different", MessageBoxButtons.YesNoCancel,
+                    & Global.Microsoft.VisualBasic.vbCrLf & differences.ToString(), "Network Settings Are Different", MessageBoxButtons.YesNoCancel,
                                                     MessageBoxIcon.Information)
                     ' Only Yes changes the device, and only after administrator access has been
                     ' confirmed. If access is not granted, or the write fails, the upload still
