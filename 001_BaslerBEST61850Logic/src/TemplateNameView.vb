@@ -32,6 +32,7 @@ Public Class TemplateNameView
     ''' </summary>
     Private Sub uiOK_Click(ByVal sender As System.Object,
                            ByVal e As System.EventArgs) Handles uiOK.Click
+        Me.DialogResult = DialogResult.OK
         Me.Hide()
     End Sub
 

@@ -172,7 +172,7 @@ namespace DevExpress.XtraEditors
 
         protected override void OnValidating(CancelEventArgs e)
         {
-            if (!Properties.Mask.Accepts(Text)) { e.Cancel = true; System.Media.SystemSounds.Beep.Play(); return; }
+            if (!Properties.Mask.Accepts(Text)) { e.Cancel = true; return; }
             base.OnValidating(e);
         }
 

@@ -262,6 +262,8 @@ namespace DevExpress.XtraTreeList
         ImageCollection images;
         int nextId, loading;
         bool quiet; // while the view is rebuilt or moved, its events are not the user's
+        bool clickPending; // Mono's TreeView raises MouseClick on nodes only
+        bool refocusing; // Mono gives no control the focus back when a modal dialog closes, nor to this one on a click
         string filter = "";
         Func<TreeListNode, bool> passes = n => true;
         TreeListNode focused;
@@ -297,17 +299,17 @@ namespace DevExpress.XtraTreeList
                 n.SetValue(0, e.Label);
                 CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(Columns[0], n, e.Label));
             };
-            tree.MouseDown += (s, e) => { if (e.Button == MouseButtons.Right && tree.GetNodeAt(e.Location) is TreeNode t) tree.SelectedNode = t; OnMouseDown(Shift(e)); };
-            tree.MouseUp += (s, e) => OnMouseUp(Shift(e));
+            tree.MouseDown += (s, e) => { if (e.Button == MouseButtons.Right && tree.GetNodeAt(e.Location) is TreeNode t) tree.SelectedNode = t; clickPending = true; if (!tree.Focused && FindForm()?.ContainsFocus == false) { refocusing = true; tree.Focus(); refocusing = false; } OnMouseDown(Shift(e)); };
+            tree.MouseUp += (s, e) => { OnMouseUp(Shift(e)); if (clickPending) { clickPending = false; OnMouseClick(Shift(e)); } };
             tree.MouseMove += (s, e) => OnMouseMove(Shift(e));
-            tree.MouseClick += (s, e) => OnMouseClick(Shift(e));
+            tree.MouseClick += (s, e) => { clickPending = false; OnMouseClick(Shift(e)); };
             tree.MouseDoubleClick += (s, e) => OnMouseDoubleClick(Shift(e));
             tree.Click += (s, e) => OnClick(e);
             tree.DoubleClick += (s, e) => OnDoubleClick(e);
             tree.KeyDown += (s, e) => OnKeyDown(e);
             tree.KeyUp += (s, e) => OnKeyUp(e);
             tree.KeyPress += (s, e) => OnKeyPress(e);
-            tree.GotFocus += (s, e) => OnGotFocus(e);
+            tree.GotFocus += (s, e) => { if (!refocusing) OnGotFocus(e); };
             tree.DragEnter += (s, e) => OnDragEnter(e);
             tree.DragLeave += (s, e) => OnDragLeave(e);
             tree.DragDrop += (s, e) => OnDragDrop(e);
