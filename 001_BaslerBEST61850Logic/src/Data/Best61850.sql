@@ -34,13 +34,21 @@ INSERT INTO DeviceVersionData VALUES (1, 'BE1-11', 5, 'Version 5 (CC 18 and late
 
 -- The template name is "BE1-11-" and the options in ID order: 14 characters, style number positions 7 to 20.
 -- Positions the rules mask with '*' (GenerateTemplateName) are fixed parts; 12 must be 5 or 6 (IEC 61850).
+-- One combo a character: the Template Selection dialog sizes itself to its combos.
 INSERT INTO StyleChart VALUES (1, 'BE1-11', 'Application', 'Application', 1, 7, 1, 0, 0),
     (2, 'BE1-11', 'PhaseCT', 'Phase Current Inputs', 2, 8, 1, 0, 1),
-    (3, 'BE1-11', 'Fixed1', 'Not Part of the Template', 3, 9, 3, 1, 0),
-    (4, 'BE1-11', 'Communication', 'Communication', 4, 12, 1, 0, 0),
-    (5, 'BE1-11', 'Fixed2', 'Not Part of the Template', 3, 13, 2, 1, 0),
-    (6, 'BE1-11', 'Option1', 'Option 1', 5, 15, 1, 0, 0),
-    (7, 'BE1-11', 'Fixed3', 'Not Part of the Template', 3, 16, 5, 1, 0);
+    (3, 'BE1-11', 'Fixed9', 'Not Part of the Template', 3, 9, 1, 1, 0),
+    (4, 'BE1-11', 'Fixed10', 'Not Part of the Template', 3, 10, 1, 1, 0),
+    (5, 'BE1-11', 'Fixed11', 'Not Part of the Template', 3, 11, 1, 1, 0),
+    (6, 'BE1-11', 'Communication', 'Communication', 4, 12, 1, 0, 0),
+    (7, 'BE1-11', 'Fixed13', 'Not Part of the Template', 3, 13, 1, 1, 0),
+    (8, 'BE1-11', 'Fixed14', 'Not Part of the Template', 3, 14, 1, 1, 0),
+    (9, 'BE1-11', 'Option1', 'Option 1', 5, 15, 1, 0, 0),
+    (10, 'BE1-11', 'Fixed16', 'Not Part of the Template', 3, 16, 1, 1, 0),
+    (11, 'BE1-11', 'Fixed17', 'Not Part of the Template', 3, 17, 1, 1, 0),
+    (12, 'BE1-11', 'Fixed18', 'Not Part of the Template', 3, 18, 1, 1, 0),
+    (13, 'BE1-11', 'Fixed19', 'Not Part of the Template', 3, 19, 1, 1, 0),
+    (14, 'BE1-11', 'Fixed20', 'Not Part of the Template', 3, 20, 1, 1, 0);
 
 -- ApplicationField lists the applications ("-M") an option is not offered for.
 INSERT INTO StyleChartOptions VALUES (1, 'BE1-11', 'Application', 'F', 0, NULL, 'Feeder', 11),
@@ -52,14 +60,21 @@ INSERT INTO StyleChartOptions VALUES (1, 'BE1-11', 'Application', 'F', 0, NULL, 
     (7, 'BE1-11', 'PhaseCT', '1', 0, NULL, 'One Set of Phase CTs', 21),
     (8, 'BE1-11', 'PhaseCT', '2', 0, NULL, 'Two Sets of Phase CTs', 22),
     (9, 'BE1-11', 'PhaseCT', '6', 1, NULL, 'Two Sets of Phase CTs, Special', 23),
-    (10, 'BE1-11', 'Fixed1', '***', 0, NULL, 'Any', 30),
+    (17, 'BE1-11', 'Fixed9', '*', 0, NULL, 'Any', 30),
+    (18, 'BE1-11', 'Fixed10', '*', 0, NULL, 'Any', 30),
+    (19, 'BE1-11', 'Fixed11', '*', 0, NULL, 'Any', 30),
     (11, 'BE1-11', 'Communication', '5', 0, NULL, 'Ethernet, IEC 61850', 41),
     (12, 'BE1-11', 'Communication', '6', 0, NULL, 'Ethernet, IEC 61850 and Modbus', 42),
-    (13, 'BE1-11', 'Fixed2', '**', 0, NULL, 'Any', 30),
+    (21, 'BE1-11', 'Fixed13', '*', 0, NULL, 'Any', 30),
+    (22, 'BE1-11', 'Fixed14', '*', 0, NULL, 'Any', 30),
     (14, 'BE1-11', 'Option1', '0', 0, NULL, 'None', 51),
     (15, 'BE1-11', 'Option1', 'E', 0, '-F-G-I-T-D', 'Reverse Power (40Q)', 52),
     (16, 'BE1-11', 'Option1', 'U', 0, '-F-G-I-T-D', 'Reverse Power (40Q), Unbalance', 53),
-    (17, 'BE1-11', 'Fixed3', '*****', 0, NULL, 'Any', 30);
+    (24, 'BE1-11', 'Fixed16', '*', 0, NULL, 'Any', 30),
+    (25, 'BE1-11', 'Fixed17', '*', 0, NULL, 'Any', 30),
+    (26, 'BE1-11', 'Fixed18', '*', 0, NULL, 'Any', 30),
+    (27, 'BE1-11', 'Fixed19', '*', 0, NULL, 'Any', 30),
+    (28, 'BE1-11', 'Fixed20', '*', 0, NULL, 'Any', 30);
 
 -- Every style: one option per chart entry, skipping options the application excludes.
 CREATE TEMP VIEW Styles AS
