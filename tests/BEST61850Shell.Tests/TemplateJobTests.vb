@@ -6,9 +6,6 @@ Imports BEST61850Shell
 Imports DevExpress.XtraTreeList
 Imports DevExpress.XtraTreeList.Nodes
 
-' Mono's WinForms hangs with two UI threads at once, so these tests run one at a time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ' The template, device info and validation jobs, run through the main form's controller and the
 ' program's own dialogs (answered as a user would). Windows need a display: run under xvfb-run.
 Public Class TemplateJobTests
