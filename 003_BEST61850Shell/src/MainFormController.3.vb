@@ -132,10 +132,10 @@ Partial Public Class MainFormController
                 If (hitInfo.HitInfoType = HitInfoType.Cell Or hitInfo.HitInfoType = HitInfoType.RowIndicator) AndAlso hitInfo.Node.Level > 0 Then
                     Me._mainForm.uiWorkSpaceTreeList.SetFocusedNode(hitInfo.Node)
 
-                    ' An empty third column marks an SCD node. True marks a CID that can be
-                    ' validated and uploaded. False at level 1 leaves only Remove, and False
-                    ' deeper shows no menu.
-                    If hitInfo.Node.GetValue(2).ToString().Length = 0 Then
+                    ' An empty third column or child nodes mark an SCD node (an opened workspace
+                    ' gives SCDs True there). True marks a CID that can be validated and uploaded.
+                    ' False at level 1 leaves only Remove, and False deeper shows no menu.
+                    If hitInfo.Node.GetValue(2).ToString().Length = 0 OrElse hitInfo.Node.HasChildren Then
                         Me._mainForm.cmWorkspaceSCD.ShowPopup(Me._mainForm.uiBarManager, Me._mainForm.uiWorkSpaceTreeList.PointToScreen(New Point(e.X, e.Y)))
                     ElseIf Convert.ToBoolean(hitInfo.Node.GetValue(2)) Then
                         Me._mainForm.cmValidation.Visibility = BarItemVisibility.Always

@@ -324,6 +324,7 @@ Partial Public Class MainFormController
                 If isOK Then
                     _mainForm.uiWorkSpaceTreeList.DeleteNode(node)
                     HandleMessages(String.Format("Workspace SCD {0} removed.", scdName))
+                    WorkspaceChanged = True
                 End If
             End If
         Catch e As Exception
