@@ -301,6 +301,7 @@ Partial Class FileCompareSetup
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.uiCloseBtn
         Me.ClientSize = New System.Drawing.Size(477, 343)
+        Me.AutoSize = True
         Me.ControlBox = False
         Me.Controls.Add(Me.uiRightFlowLayoutPanel)
         Me.Controls.Add(Me.uiLeftFlowLayoutPanel)

@@ -643,6 +643,9 @@ namespace DevExpress.XtraTreeList
         }
 
         /// <summary>Previews a print of the rows as they are shown, one line a row.</summary>
+        /// <summary>Shows the visible rows as Letter pages (100 dpi, one-inch margins) in a preview window whose
+        /// Print button sends them to the printer. Mono's own preview needs an installed printer even to draw the
+        /// pages, so they are drawn on bitmaps here.</summary>
         public void ShowPrintPreview()
         {
             var lines = new List<string>();
@@ -650,18 +653,31 @@ namespace DevExpress.XtraTreeList
             foreach (var n in VisibleNodes())
                 lines.Add(new string(' ', n.Level * 4) + string.Join("    ", cols.Select(c => n.GetDisplayText(c.AbsoluteIndex))));
             int next = 0;
+            Func<Graphics, Rectangle, bool> drawPage = (g, m) =>
+            {
+                float y = m.Top, h = Font.GetHeight(g);
+                while (next < lines.Count && y + h <= m.Bottom) { g.DrawString(lines[next++], Font, Brushes.Black, m.Left, y); y += h; }
+                return next < lines.Count;
+            };
+            var pages = new List<Bitmap>();
+            do
+            {
+                pages.Add(new Bitmap(850, 1100));
+                using (var g = Graphics.FromImage(pages[pages.Count - 1])) { g.Clear(Color.White); drawPage(g, new Rectangle(100, 100, 650, 900)); }
+            } while (next < lines.Count);
             using (var doc = new PrintDocument())
-            using (var dialog = new PrintPreviewDialog { Document = doc, Width = 800, Height = 600 })
+            using (var dialog = new Form { Text = "Print Preview", Size = new Size(900, 700), StartPosition = FormStartPosition.CenterParent, ShowInTaskbar = false })
             {
                 doc.BeginPrint += (s, e) => next = 0;
-                doc.PrintPage += (s, e) =>
-                {
-                    float y = e.MarginBounds.Top, h = Font.GetHeight(e.Graphics);
-                    while (next < lines.Count && y + h <= e.MarginBounds.Bottom) { e.Graphics.DrawString(lines[next++], Font, Brushes.Black, e.MarginBounds.Left, y); y += h; }
-                    e.HasMorePages = next < lines.Count;
-                };
+                doc.PrintPage += (s, e) => e.HasMorePages = drawPage(e.Graphics, e.MarginBounds);
+                var list = new FlowLayoutPanel { Dock = DockStyle.Fill, AutoScroll = true, FlowDirection = FlowDirection.TopDown, WrapContents = false, BackColor = Color.Gray };
+                list.Controls.AddRange(pages.Select(p => new PictureBox { Image = p, Size = p.Size, Margin = new Padding(20) }).ToArray());
+                var print = new Button { Text = "Print", Dock = DockStyle.Top };
+                print.Click += (s, e) => { try { doc.Print(); } catch (InvalidPrinterException ex) { MessageBox.Show(dialog, ex.Message, dialog.Text); } };
+                dialog.Controls.AddRange(new Control[] { list, print });
                 dialog.ShowDialog(FindForm());
             }
+            pages.ForEach(p => p.Dispose());
         }
     }
 }
