@@ -1,5 +1,4 @@
 Imports System.Data
-Imports System.Reflection
 Imports Basler.BEST61850.Logic
 Imports BEST61850Shell
 Imports DevExpress.XtraGrid.Views.Grid
@@ -11,30 +10,16 @@ Public Class EditingJobTests
     ' Opens the main window, makes two IEDs from the BE1-11 template as a double-click does (Template
     ' Selection, OK), shows the first and runs f on the UI thread.
     Private Shared Sub WithTwoIeds(f As Action(Of MainForm, MainFormController))
-        Dim failure As Exception = Nothing
-        Dim t As New Thread(Sub()
-                                Try
-                                    Using form As New MainForm()
-                                        form.Show()
-                                        Dim ctrl = CType(GetType(MainForm).GetField("_controller", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), MainFormController)
-                                        Dim template = form.uiTemplatesTreeList.Nodes(0).Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode)().First(Function(n) n.GetValue(0).ToString() = "BE1-11")
-                                        For i = 1 To 2
-                                            WhileOpen(Sub() ctrl.CopyCIDTemplateToWorkspace(template), Sub(w) CType(w.Controls.Find("uiOK", True)(0), Button).PerformClick())
-                                        Next
-                                        form.uiWorkSpaceTreeList.FocusedNode = form.uiWorkSpaceTreeList.Nodes(0).Nodes(0)
-                                        Application.DoEvents()
-                                        f(form, ctrl)
-                                        ctrl.WorkspaceChanged = False
-                                        form.Close()
-                                    End Using
-                                Catch ex As Exception
-                                    failure = ex
-                                End Try
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If failure IsNot Nothing Then Throw New Exception("On the UI thread: " & failure.ToString(), failure)
+        WithMainForm(Sub(form, ctrl)
+                         Dim template = NodeNamed(form.uiTemplatesTreeList.Nodes(0).Nodes, "BE1-11")
+                         For i = 1 To 2
+                             WhileOpen(Sub() ctrl.CopyCIDTemplateToWorkspace(template), Sub(w) Named(Of Button)(w, "uiOK").PerformClick())
+                         Next
+                         form.uiWorkSpaceTreeList.FocusedNode = form.uiWorkSpaceTreeList.Nodes(0).Nodes(0)
+                         Application.DoEvents()
+                         f(form, ctrl)
+                         ctrl.WorkspaceChanged = False
+                     End Sub, close:=True)
     End Sub
 
     ' Runs run; each window that opens over the main window meanwhile is handed once to handle,

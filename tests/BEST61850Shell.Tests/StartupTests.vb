@@ -4,36 +4,15 @@ Imports Basler.Utilities
 ' Windows need a display: run under xvfb-run.
 Public Class StartupTests
 
-    ' Runs f on a new STA thread and waits for it.
-    Private Shared Sub OnStaThread(f As Action)
-        Dim failure As Exception = Nothing
-        Dim t As New Thread(Sub()
-                                Try
-                                    f()
-                                Catch ex As Exception
-                                    failure = ex
-                                End Try
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If failure IsNot Nothing Then Throw New Exception("On the UI thread: " & failure.Message, failure)
-    End Sub
-
     <Fact>
     Public Sub MainFormShowsWorkspaceRootAndBaslerTemplate()
-        OnStaThread(Sub()
-                        Using form As New BEST61850Shell.MainForm()
-                            form.Show()
-                            Application.DoEvents()
-                            Assert.Equal("Workspace", form.uiWorkSpaceTreeList.Nodes(0).GetValue(0).ToString())
-                            Assert.Equal("Untitled", form.tabWorkSpace.TabPages(0).Text)
-                            Dim baslerTemplates = form.uiTemplatesTreeList.Nodes(0)
-                            Assert.Equal("Basler Templates", baslerTemplates.GetValue(0).ToString())
-                            Assert.Contains("BE1-11", baslerTemplates.Nodes.Cast(Of DevExpress.XtraTreeList.Nodes.TreeListNode)().Select(Function(n) n.GetValue(0).ToString()))
-                            form.Close()
-                        End Using
-                    End Sub)
+        WithMainForm(Sub(form, controller)
+                         Assert.Equal("Workspace", form.uiWorkSpaceTreeList.Nodes(0).GetValue(0).ToString())
+                         Assert.Equal("Untitled", form.tabWorkSpace.TabPages(0).Text)
+                         Dim baslerTemplates = form.uiTemplatesTreeList.Nodes(0)
+                         Assert.Equal("Basler Templates", baslerTemplates.GetValue(0).ToString())
+                         Assert.Contains("BE1-11", Names(baslerTemplates.Nodes))
+                     End Sub, close:=True)
     End Sub
 
     <Fact>

@@ -1,5 +1,4 @@
 Imports System.Drawing
-Imports System.Reflection
 Imports System.Xml
 Imports Basler.BEST61850.Logic
 Imports BEST61850Shell
@@ -52,44 +51,15 @@ Public Class TemplateJobTests
         End Sub
     End Class
 
-    Private Shared Sub Press(dialog As Form, ParamArray captions As String())
-        Dim buttons = Find(Of Button)(dialog)
-        captions.Select(Function(c) buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = c)).First(Function(b) b IsNot Nothing).PerformClick()
-    End Sub
-
-    Private Shared Function Find(Of T As Control)(parent As Control) As IEnumerable(Of T)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) If(TypeOf c Is T, {DirectCast(c, T)}, {}).Concat(Find(Of T)(c)))
-    End Function
-
-    Private Shared Function Named(Of T As Control)(dialog As Form, name As String) As T
-        Return DirectCast(dialog.Controls.Find(name, True).Single(), T)
-    End Function
-
     ' Runs the job on a new STA thread with the main form shown and its controller.
     Private Shared Sub WithMainForm(job As Action(Of MainForm, MainFormController, Dialogs))
-        Dim failure As Exception = Nothing
-        Dim t As New Thread(Sub()
-                                Try
-                                    Using form As New MainForm(), dialogs As New Dialogs()
-                                        form.Show()
-                                        Application.DoEvents()
-                                        Dim controller = DirectCast(GetType(MainForm).GetField("_controller", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), MainFormController)
-                                        job(form, controller, dialogs)
-                                        If dialogs.Failure IsNot Nothing Then Throw dialogs.Failure
-                                    End Using
-                                Catch ex As Exception
-                                    failure = ex
-                                End Try
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If failure IsNot Nothing Then Throw New Exception("On the UI thread: " & failure.Message, failure)
+        UiTestHelpers.WithMainForm(Sub(form, controller)
+                                       Using dialogs As New Dialogs()
+                                           job(form, controller, dialogs)
+                                           If dialogs.Failure IsNot Nothing Then Throw dialogs.Failure
+                                       End Using
+                                   End Sub)
     End Sub
-
-    Private Shared Function NodeNamed(nodes As TreeListNodes, name As String) As TreeListNode
-        Return nodes.Cast(Of TreeListNode)().FirstOrDefault(Function(n) n.GetValue(0).ToString() = name)
-    End Function
 
     ' Where the node's text is drawn, in the tree's coordinates.
     Private Shared Function PointOf(tree As TreeList, node As TreeListNode) As Point
@@ -172,7 +142,7 @@ Public Class TemplateJobTests
 
                 ' Move: drag the second template onto the first.
                 Dim tree = form.uiTemplatesTreeList
-                Dim user = Function() tree.Nodes(1).Nodes.Cast(Of TreeListNode)().Select(Function(n) n.GetValue(0).ToString()).Where(Function(n) n.StartsWith(first)).ToList()
+                Dim user = Function() Names(tree.Nodes(1).Nodes).Where(Function(n) n.StartsWith(first)).ToList()
                 Assert.Equal({first, second}, user())
                 Dim p = PointOf(tree, NodeNamed(tree.Nodes(1).Nodes, second))
                 controller.TemplatesMouseDown(New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))

@@ -6,33 +6,6 @@ Imports DevExpress.XtraBars
 ' Tools, View, Help and the Status panel. Windows need a display: run under xvfb-run.
 Public Class ToolsJobTests
 
-    Private Shared Sub OnStaThread(f As Action)
-        Dim failure As Exception = Nothing
-        Dim t As New Thread(Sub()
-                                Try
-                                    f()
-                                Catch ex As Exception
-                                    failure = ex
-                                End Try
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If failure IsNot Nothing Then Throw New Exception("On the UI thread: " & failure.Message, failure)
-    End Sub
-
-    ' Runs f with the main window shown, as the program starts it.
-    Private Shared Sub WithMainForm(f As Action(Of BEST61850Shell.MainForm))
-        OnStaThread(Sub()
-                        Using form As New BEST61850Shell.MainForm()
-                            form.Show()
-                            Application.DoEvents()
-                            f(form)
-                            form.Close()
-                        End Using
-                    End Sub)
-    End Sub
-
     ' The main menu item at the path of captions, as a user picks it.
     Private Shared Function MenuItem(form As Form, ParamArray path As String()) As ToolStripMenuItem
         Dim items As ToolStripItemCollection = form.MainMenuStrip.Items
@@ -71,39 +44,39 @@ Public Class ToolsJobTests
 
     <Fact>
     Public Sub ClosingTheEventLogUnchecksItsMenuItem()
-        WithMainForm(Sub(form)
+        WithMainForm(Sub(form, controller)
                          form.uiToolsViewEventLog.PerformClick()
                          Dim viewer As EventLogView = Application.OpenForms.OfType(Of EventLogView)().Single()
                          viewer.Close()
                          Assert.False(form.uiToolsViewEventLog.Checked)
                          Assert.Empty(Application.OpenForms.OfType(Of EventLogView)())
-                     End Sub)
+                     End Sub, close:=True)
     End Sub
 
     <Fact>
     Public Sub PanelCloseBoxUnchecksTheViewItemWhichShowsItAgain()
-        WithMainForm(Sub(form)
+        WithMainForm(Sub(form, controller)
                          form.uiStatusPanel.HideImmediately() ' what its close box does
                          Assert.False(form.uiViewStatus.Checked)
                          MenuItem(form, "View", "Status").PerformClick()
                          Assert.Equal(DevExpress.XtraBars.Docking.DockVisibility.Visible, form.uiStatusPanel.Visibility)
                          Assert.True(form.uiStatusPanel.Visible)
-                     End Sub)
+                     End Sub, close:=True)
     End Sub
 
     <Fact>
     Public Sub UpdaterFindingANewerVersionShowsTheUpdateItem()
-        WithMainForm(Sub(form)
+        WithMainForm(Sub(form, controller)
                          Assert.Equal(BarItemVisibility.Never, form.uiInternalUpdateAvailable.Visibility)
                          ' What the updater calls when its feed names a newer version than the program's.
                          Basler.SparkleDotNET.SUUpdater.SharedUpdater().IntUpdateFoundDelegate.Invoke()
                          Assert.Equal(BarItemVisibility.Always, form.uiInternalUpdateAvailable.Visibility)
-                     End Sub)
+                     End Sub, close:=True)
     End Sub
 
     <Fact>
     Public Sub DevGestureShowsTheDevTabAndClearEmptiesBothLogs()
-        WithMainForm(Sub(form)
+        WithMainForm(Sub(form, controller)
                          Dim drop = Sub(keyState As Integer) GetType(Control).GetMethod("OnDragDrop", BindingFlags.NonPublic Or BindingFlags.Instance) _
                              .Invoke(form.tabEvents, {New DragEventArgs(New DataObject("Test"), keyState, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)})
                          drop(4) ' Shift alone
@@ -115,6 +88,6 @@ Public Class ToolsJobTests
                          form.txtLog.ContextMenuStrip.Items(0).PerformClick()
                          form.txtDev.ContextMenuStrip.Items(0).PerformClick()
                          Assert.Equal("", form.txtLog.Text & form.txtDev.Text)
-                     End Sub)
+                     End Sub, close:=True)
     End Sub
 End Class

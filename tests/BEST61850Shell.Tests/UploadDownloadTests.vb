@@ -7,9 +7,6 @@ Imports Basler.DeviceLibrary
 Imports Basler.Utilities
 Imports BEST61850Shell
 
-' Each test runs the program's windows on a UI thread of its own; two at once would answer each other's dialogs.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' Upload and download of a CID against the device simulator (stubs/DeviceSimulator, started as README
 ''' starts it, on a free port of 127.0.0.1). The dialogs the program opens are answered as a user
@@ -48,56 +45,41 @@ Public Class UploadDownloadTests
 
     ' Runs f on a new STA thread, where a timer answers each dialog that opens meanwhile.
     Private Sub OnUiThread(f As Action)
-        Dim failure As Exception = Nothing
-        Dim t As New Thread(Sub()
-                                Dim answered As New HashSet(Of Form)
-                                Using timer As New Windows.Forms.Timer With {.Interval = 100}
-                                    AddHandler timer.Tick, Sub()
-                                                               For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(d) d.Modal AndAlso d.Visible AndAlso answered.Add(d)).ToList()
-                                                                   Answer(dialog)
-                                                               Next
-                                                           End Sub
-                                    timer.Start()
-                                    Try
-                                        f()
-                                    Catch ex As Exception
-                                        failure = ex
-                                    End Try
-                                End Using
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If failure IsNot Nothing Then Throw New Exception("On the UI thread: " & failure.Message, failure)
+        OnStaThread(Sub() Answering(f))
     End Sub
 
-    Private Sub Answer(dialog As Form)
+    Private Sub Answering(f As Action)
+        Dim answered As New HashSet(Of Form)
+        Using timer As New Windows.Forms.Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(d) d.Modal AndAlso d.Visible AndAlso answered.Add(d)).ToList()
+                                           AnswerDialog(dialog)
+                                       Next
+                                   End Sub
+            timer.Start()
+            f()
+        End Using
+    End Sub
+
+    Private Sub AnswerDialog(dialog As Form)
         If TypeOf dialog Is WaitView Then Return
         _seen.Add(dialog.Text)
         If TypeOf dialog Is NewConnectionSelector Then
             Dim boxes As List(Of TextBox) = AllControls(dialog).OfType(Of TextBox)().ToList()  ' the address, then the port
             boxes(0).Text = "127.0.0.1"
             boxes(1).Text = _port.ToString()
-            AllControls(dialog).OfType(Of Button)().First(Function(b) b.Text = "&Connect").PerformClick()
+            Press(dialog, "Connect")
         ElseIf TypeOf dialog Is LogonView Then
             Dim logon As LogonView = DirectCast(dialog, LogonView)
             logon.uiUsername.Text = "admin"
             logon.uiPassword.Text = _password
             logon.uiLogOn.PerformClick()
         ElseIf TypeOf dialog Is TemplateSelectionView Then
-            DirectCast(dialog.Controls.Find("uiOK", True)(0), Button).PerformClick()
+            Named(Of Button)(dialog, "uiOK").PerformClick()
         Else
             dialog.DialogResult = If(_answers.ContainsKey(dialog.Text), _answers(dialog.Text), DialogResult.OK)
         End If
     End Sub
-
-    Private Shared Function AllControls(parent As Control) As List(Of Control)
-        AllControls = New List(Of Control)
-        For Each c As Control In parent.Controls
-            AllControls.Add(c)
-            AllControls.AddRange(AllControls(c))
-        Next
-    End Function
 
     ' Clicks the menu item that shows item, as the user does.
     Private Shared Sub Click(item As DevExpress.XtraBars.BarItem)
@@ -122,21 +104,16 @@ Public Class UploadDownloadTests
         _answers("Restart Device") = DialogResult.No
         _answers("Workspace Changed") = DialogResult.No
         Dim cidName As String = Nothing, downloaded As String = Nothing
-        OnUiThread(Sub()
-                       Using form As New MainForm()
-                           form.Show()
-                           Application.DoEvents()
-                           Dim controller As MainFormController = DirectCast(GetType(MainForm).GetField("_controller", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), MainFormController)
-                           Dim node = controller.CopyCIDTemplateToWorkspace(form.uiTemplatesTreeList.Nodes(0).Nodes(0))
-                           cidName = node.GetValue(0).ToString()
-                           form.uiWorkSpaceTreeList.FocusedNode = node
-                           Click(form.cmUpload)
-                           controller.RemoveWorkspaceCID(node, False)
-                           Click(form.uiDownloadCID)
-                           downloaded = form.uiWorkSpaceTreeList.FocusedNode?.GetValue(0).ToString()
-                           form.Close()
-                       End Using
-                   End Sub)
+        WithMainForm(Sub(form, controller) Answering(Sub()
+                                                         Dim node = controller.CopyCIDTemplateToWorkspace(form.uiTemplatesTreeList.Nodes(0).Nodes(0))
+                                                         cidName = node.GetValue(0).ToString()
+                                                         form.uiWorkSpaceTreeList.FocusedNode = node
+                                                         Click(form.cmUpload)
+                                                         controller.RemoveWorkspaceCID(node, False)
+                                                         Click(form.uiDownloadCID)
+                                                         downloaded = form.uiWorkSpaceTreeList.FocusedNode?.GetValue(0).ToString()
+                                                         form.Close()
+                                                     End Sub))
         Assert.Contains(String.Format("<IED name=""{0}""", cidName), File.ReadAllText(_cidFile))
         Assert.Equal({"BE1-11 BEST61850™ Template Selection", "Device Connection", "Login", "Successful", "Restart Device", "Device Connection", "Workspace Changed"}, _seen)
         Assert.Equal(cidName, downloaded)

@@ -10,57 +10,13 @@ Public Class WorkspaceJobTests
 
     Private Shared ReadOnly Data As String = AppDomain.CurrentDomain.BaseDirectory
 
-    ' Runs f with a shown main window and its controller on a new STA thread.
-    Private Shared Sub WithMainForm(f As Action(Of BEST61850Shell.MainForm, BEST61850Shell.MainFormController))
-        Dim failure As Exception = Nothing
-        Dim t As New Thread(Sub()
-                                Try
-                                    Using form As New BEST61850Shell.MainForm()
-                                        form.Show()
-                                        Application.DoEvents()
-                                        f(form, CType(GetType(BEST61850Shell.MainForm).GetField("_controller", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), BEST61850Shell.MainFormController))
-                                    End Using
-                                Catch ex As Exception
-                                    failure = ex
-                                End Try
-                            End Sub)
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        t.Join()
-        If failure IsNot Nothing Then Throw New Exception("On the UI thread: " & failure.ToString(), failure)
-    End Sub
-
-    ' Clicks the button of the next window titled caption once it shows; a file name, when given,
-    ' is typed into the dialog's file name box first.
-    Private Shared Sub Answer(caption As String, button As String, Optional fileName As String = Nothing)
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   Dim f As Form = Application.OpenForms.Cast(Of Form)().ToList().FirstOrDefault(Function(x) x.Text = caption AndAlso x.Visible)
-                                   If f Is Nothing Then Return
-                                   timer.Dispose()
-                                   Dim controls As List(Of Control) = AllControls(f)
-                                   If fileName IsNot Nothing Then controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
-                                   controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = button).PerformClick()
-                               End Sub
-        timer.Start()
-    End Sub
-
-    Private Shared Function AllControls(c As Control) As List(Of Control)
-        Dim result As New List(Of Control)
-        For Each child As Control In c.Controls
-            result.Add(child)
-            result.AddRange(AllControls(child))
-        Next
-        Return result
-    End Function
-
     Private Shared Function AddSCL(controller As BEST61850Shell.MainFormController, name As String) As TreeListNode
         Answer("Open", "Open", Path.Combine(Data, name))
         Return controller.OpenSCL()
     End Function
 
     Private Shared Function WorkspaceNames(form As BEST61850Shell.MainForm) As String
-        Return String.Join(",", form.uiWorkSpaceTreeList.Nodes(0).Nodes.Cast(Of TreeListNode)().Select(Function(n) n.GetValue(0).ToString()))
+        Return String.Join(",", Names(form.uiWorkSpaceTreeList.Nodes(0).Nodes))
     End Function
 
     ' A point inside the row of the named node, in the tree's own coordinates.
@@ -136,7 +92,7 @@ Public Class WorkspaceJobTests
                                                     timer.Dispose()
                                                     Answer("Open", "Open", Path.Combine(Data, "REL1.cid"))
                                                     Answer("Missing External References", "Continue")
-                                                    AllControls(Application.OpenForms.OfType(Of BEST61850Shell.PrivateNotValidForm)().First()).OfType(Of Button)().First(Function(b) b.Text = "Add SCL").PerformClick()
+                                                    Press(Application.OpenForms.OfType(Of BEST61850Shell.PrivateNotValidForm)().First(), "Add SCL")
                                                 End Sub
                          timer.Start()
                          Assert.Equal(BEST61850Shell.MainFormController.Validated.Retry, controller.RefreshPrivateSectionForCID(subscriber, Nothing))
