@@ -1,4 +1,3 @@
-Imports System.Data
 Imports Basler.BEST61850.Logic
 Imports BEST61850Shell
 Imports DevExpress.XtraGrid.Views.Grid

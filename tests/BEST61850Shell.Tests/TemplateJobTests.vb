@@ -1,4 +1,3 @@
-Imports System.Drawing
 Imports System.Xml
 Imports Basler.BEST61850.Logic
 Imports BEST61850Shell

@@ -1,5 +1,3 @@
-Imports System.Data
-Imports System.Drawing
 Imports System.Reflection
 Imports Basler.BEST61850.Logic
 Imports DevExpress.XtraTreeList.Nodes
