@@ -57,7 +57,6 @@ Partial Class Dataset
         '
         'btnAddDataset
         '
-        Me.btnAddDataset.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnAddDataset.Location = New System.Drawing.Point(536, 282)
         Me.btnAddDataset.Name = "btnAddDataset"
         Me.btnAddDataset.Size = New System.Drawing.Size(75, 24)

@@ -300,8 +300,8 @@ Public Class Dataset
 
         If txtDatasetName.Text.Length = 0 Then
             MessageBox.Show("Dataset name is required.", "Missing Dataset Name", MessageBoxButtons.OK)
-            ' The button's DialogResult is OK. Resetting it to None keeps the dialog open after a
-            ' validation message.
+            ' The button sets no DialogResult; only an accepted entry closes the dialog with OK, so
+            ' it stays open after a validation message.
             Me.DialogResult = DialogResult.None
             Exit Sub
         End If
@@ -333,6 +333,7 @@ Public Class Dataset
         End If
 
         _controller.AddDataset(newDataStructure)
+        Me.DialogResult = DialogResult.OK
 
     End Sub
 

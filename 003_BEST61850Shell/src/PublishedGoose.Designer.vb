@@ -137,7 +137,6 @@ Partial Class PublishedGoose
         '
         'btnAdd
         '
-        Me.btnAdd.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnAdd.Location = New System.Drawing.Point(274, 284)
         Me.btnAdd.Name = "btnAdd"
         Me.btnAdd.Size = New System.Drawing.Size(75, 24)

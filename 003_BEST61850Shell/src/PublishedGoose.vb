@@ -152,8 +152,8 @@ Public Class PublishedGoose
 
             If text.Length > 0 Then
                 MessageBox.Show(String.Format("{0} cannot be blank.", text), "Missing Field", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                ' btnAdd has DialogResult OK, so resetting to None keeps the dialog open for
-                ' correction.
+                ' btnAdd sets no DialogResult; only an accepted entry closes the dialog with OK,
+                ' so it stays open for correction.
                 Me.DialogResult = System.Windows.Forms.DialogResult.None
             ElseIf checkGooseNameExists AndAlso _sclManager.CheckIfGoosePublishNameExists(_cidName, _scdName, txtGSEControlName.Text) Then
                 MessageBox.Show(String.Format("GOOSE Control Name '{0}' is already in use.  Please select a new name.", txtGSEControlName.Text), "GOOSE Control Name Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -179,6 +179,7 @@ Public Class PublishedGoose
                 End If
 
                 _controller.AddGoosePublish(goosePublish, _rowIndex)
+                Me.DialogResult = System.Windows.Forms.DialogResult.OK
             End If
 
         Catch ex As Exception

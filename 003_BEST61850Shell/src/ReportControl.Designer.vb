@@ -86,7 +86,6 @@ Partial Class ReportControl
         '
         Me.btnAddReportControl.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.btnAddReportControl.AutoSize = True
-        Me.btnAddReportControl.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.btnAddReportControl.Location = New System.Drawing.Point(542, 290)
         Me.btnAddReportControl.Name = "btnAddReportControl"
         Me.btnAddReportControl.Size = New System.Drawing.Size(81, 23)

@@ -201,8 +201,8 @@ Public Class ReportControl
 
             If (missingField.Length > 0) Then
                 MessageBox.Show(String.Format("{0} cannot be blank.", missingField), "Missing Field", MessageBoxButtons.OK)
-                ' The button's DialogResult is Cancel, so the form would close on click. Setting
-                ' None keeps it open so the user can correct the input.
+                ' The button sets no DialogResult; only an accepted entry closes the dialog with
+                ' OK, so it stays open for the user to correct the input.
                 Me.DialogResult = DialogResult.None
             ElseIf checkForUniqueName AndAlso _controller.CheckIfReportControlNameExists(txtName.Text) Then
                 MessageBox.Show(String.Format("Report Control Name '{0}' is already in use.  Please select a new name.", txtName.Text), "Report Control Name Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -219,6 +219,7 @@ Public Class ReportControl
                 If _isEdit = True Then _controller.RemoveReportControl(_originalReportName, _rowIndex)
 
                 _controller.AddReportControl(reportControlData, _rowIndex)
+                Me.DialogResult = DialogResult.OK
             End If
         Catch ex As Exception
             _controller.HandleError("Error Adding Report Control.", ex)

@@ -319,7 +319,6 @@ Partial Class SubscribedGoose
         '
         'btnAddSubscribedGoose
         '
-        Me.btnAddSubscribedGoose.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnAddSubscribedGoose.Location = New System.Drawing.Point(520, 232)
         Me.btnAddSubscribedGoose.Name = "btnAddSubscribedGoose"
         Me.btnAddSubscribedGoose.Size = New System.Drawing.Size(75, 24)

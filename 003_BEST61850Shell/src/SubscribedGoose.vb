@@ -517,8 +517,8 @@ Public Class SubscribedGoose
 
             If boxWithoutItem.Length > 0 Then
                 Windows.Forms.MessageBox.Show($"{boxWithoutItem} cannot be blank.", "Missing Field", MessageBoxButtons.OK)
-                ' The Add button has DialogResult OK, so resetting it to None keeps the dialog
-                ' open after a validation or add failure.
+                ' The Add button sets no DialogResult; only an accepted entry closes the dialog
+                ' with OK, so it stays open after a validation or add failure.
                 DialogResult = System.Windows.Forms.DialogResult.None
             Else
                 'constuct GooseSubscribeData object
@@ -551,6 +551,8 @@ Public Class SubscribedGoose
 
                 If Not _controller.AddGooseSubscribe(gooseSubscribeData) Then
                     DialogResult = System.Windows.Forms.DialogResult.None
+                Else
+                    DialogResult = System.Windows.Forms.DialogResult.OK
                 End If
             End If
 

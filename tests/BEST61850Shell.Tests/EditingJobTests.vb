@@ -235,12 +235,14 @@ Public Class EditingJobTests
     <Fact>
     Public Sub DuplicateNamesAreRefusedAndTheDialogStaysOpen()
         WithTwoIeds(Sub(form, ctrl)
+                       Dim stillOpen As New List(Of Boolean)
                        Dim refusals = WhileOpen(Sub() Press(form, form.tabDataset, form.btnAddDataset),
                                                 Sub(w)
                                                     Dim d = CType(w, Dataset)
                                                     d.txtDatasetName.Text = "GOOSEDS"
                                                     d.btnAddToList.PerformClick()
                                                     d.btnAddDataset.PerformClick()
+                                                    stillOpen.Add(d.Visible)
                                                     If d.Visible Then d.BeginInvoke(New Action(AddressOf d.btnCancel.PerformClick))
                                                 End Sub)
                        refusals.AddRange(WhileOpen(Sub() Press(form, form.tabPublishedIEDGoose, form.btnAddPublishedGoose),
@@ -248,6 +250,7 @@ Public Class EditingJobTests
                                                        Dim p = CType(w, PublishedGoose)
                                                        p.txtGSEControlName.Text = "GOOSE1"
                                                        p.btnAdd.PerformClick()
+                                                       stillOpen.Add(p.Visible)
                                                        If p.Visible Then p.BeginInvoke(New Action(AddressOf p.btnCancel.PerformClick))
                                                    End Sub))
                        WhileOpen(Sub() Press(form, form.tabReportControl, form.btnAddReportControl), Sub(w) CType(w, ReportControl).btnAddReportControl.PerformClick())
@@ -256,10 +259,12 @@ Public Class EditingJobTests
                                                        Dim r = CType(w, ReportControl)
                                                        r.txtName.Text = "brcb1"
                                                        r.btnAddReportControl.PerformClick()
+                                                       stillOpen.Add(r.Visible)
                                                        If r.Visible Then r.BeginInvoke(New Action(AddressOf r.btnCancel.PerformClick))
                                                    End Sub))
                        Assert.Equal({"Add New Dataset", "Dataset Name Error", "Add New Published GOOSE", "GOOSE Control Name Error",
                                      "Add New Report Control", "Report Control Name Error"}, refusals)
+                       Assert.Equal({True, True, True}, stillOpen)
                        Assert.Single(Cells(form.gvDataset, "Name").Where(Function(n) n = "GOOSEDS"))
                        Assert.Equal({"GOOSE1"}, Cells(form.gvPublishedGoose, "CBName"))
                        Assert.Equal({"brcb1"}, Cells(form.gvReportControls, "Name"))
