@@ -486,7 +486,7 @@ Partial Public Class SCLManager
                                                                                                      cid.SCL.DataTypeTemplates),
                                                                                                      fcda.daName,
                                                                                                      cid.SCL.DataTypeTemplates,
-                                                                                                     fcda.fc.ToString()).bType.ToLower = "boolean" Then
+                                                                                                     fcda.fc.ToString()).bType?.ToLower = "boolean" Then
 
                                                                             retList.Add(New DataTags(New LogicalNodeData(String.Empty,
                                                                                                              fcda.lnClass,
@@ -510,7 +510,7 @@ Partial Public Class SCLManager
                                                                                                              cid.SCL.DataTypeTemplates),
                                                                                                              fcda.daName,
                                                                                                              cid.SCL.DataTypeTemplates,
-                                                                                                             fcda.fc.ToString()).bType.ToLower = "boolean" Then
+                                                                                                             fcda.fc.ToString()).bType?.ToLower = "boolean" Then
 
                                                                                     retList.Add(New DataTags(New LogicalNodeData(String.Empty,
                                                                                                                     fcda.lnClass,

@@ -94,6 +94,20 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
+    Public Sub SubscribedDatasetOffersItsBooleanMembersAndLeavesStructuredOnesOut()
+        Dim name As String = _mgr.CopyCIDTemplateToWorkspace(SCLManager.TemplateType.Basler, "REL", Device, MotorStyle, 5)
+        Dim members As New List(Of DatasetDataDetails) From {
+            New DatasetDataDetails("PRO", New LogicalNodeData("MSQI_0", "MSQI", "", "1"), "SeqA.c1", "cVal.mag", "MX"),
+            New DatasetDataDetails("PRO", New LogicalNodeData("LPHD_0", "LPHD", "", "1"), "Proxy", "stVal", "ST")}
+        Assert.True(_mgr.AddDataSetToCID(New DatasetData("MeasDS", "", members), name, Nothing, SCLManager.IEDType.Workspace))
+        Assert.True(_mgr.AddGoosePublish(name, Nothing, New GoosePublishData("GCB2", "MeasDS", "1", "0002", "GCB2", "01-0C-CD-01-00-02", "0", "4", Nothing, 1000D)))
+
+        Dim tags = _mgr.GetDataTagsForSubscribedDataset(name, Nothing, "PRO", "GCB2", "MeasDS", SCLManager.IEDType.Workspace)
+        Assert.Equal({"LPHD1$Proxy$stVal"}, tags.Select(Function(t) t.ToString()))
+        Assert.Empty(_errors)
+    End Sub
+
+    <Fact>
     Public Sub UserTemplateSavedReadAndRemoved()
         Dim name As String = _mgr.CopyCIDTemplateToWorkspace(SCLManager.TemplateType.Basler, "REL", Device, MotorStyle, 5)
         Assert.True(_mgr.SaveCIDTemplate(name, "MyRelay", True, False, Nothing), String.Join(vbLf, _errors))
