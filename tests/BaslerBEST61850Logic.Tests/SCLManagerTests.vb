@@ -20,13 +20,6 @@ Public Class SCLManagerTests
     Private ReadOnly _managers As New List(Of SCLManager)
     Private ReadOnly _files As New List(Of String)
 
-    Shared Sub New()
-        ' The manager copies the product database when it is made. These tests read none of it,
-        ' so an empty file stands in where none is installed.
-        Dim productDB As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data\Best61850.dat")
-        If Not File.Exists(productDB) Then File.WriteAllBytes(productDB, New Byte() {})
-    End Sub
-
     Private Function NewManager() As SCLManager
         Dim mgr As New SCLManager(New TestApp())
         AddHandler mgr.SCLError, Sub(message) _errors.Add(message)
