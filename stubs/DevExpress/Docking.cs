@@ -6,6 +6,7 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
+using System.Xml.Linq;
 using DevExpress.Utils;
 
 namespace DevExpress.XtraBars.Docking
@@ -50,7 +51,6 @@ namespace DevExpress.XtraBars.Docking
         DockVisibility visibility = DockVisibility.Visible;
         internal DockManager Manager;
         internal Splitter Splitter;
-        internal Size FirstSize;
 
         public DockPanel()
         {
@@ -161,7 +161,6 @@ namespace DevExpress.XtraBars.Docking
             {
                 p.Manager = this;
                 p.Appearance.ApplyTo(p);
-                p.FirstSize = p.Size;
                 var parent = p.Parent ?? Form;
                 if (parent == null || p.Splitter != null || p.Dock == DockingStyle.Float || p.Dock == DockingStyle.Fill) continue;
                 p.Splitter = new Splitter { Dock = ((Control)p).Dock, MinSize = 30 };
@@ -170,14 +169,19 @@ namespace DevExpress.XtraBars.Docking
             }
         }
 
-        /// <summary>Goes back to the form's first layout: every panel shown, at its first size.
-        /// The file names the saved layout; that of the designer is the only one the program ships.</summary>
+        /// <summary>Applies the layout the file holds: for each Panel element, the panel of that
+        /// Name takes its Dock, Width or Height and Visible.</summary>
         public void RestoreLayoutFromXml(string path)
         {
-            foreach (var p in RootPanels)
+            foreach (var e in XDocument.Load(path).Root.Elements("Panel"))
             {
-                p.Size = p.FirstSize;
-                p.Show();
+                var p = RootPanels[(string)e.Attribute("Name")];
+                if (p == null) continue;
+                p.Dock = (DockingStyle)Enum.Parse(typeof(DockingStyle), (string)e.Attribute("Dock"));
+                if (p.Splitter != null) p.Splitter.Dock = ((Control)p).Dock;
+                if (e.Attribute("Width") != null) p.Width = (int)e.Attribute("Width");
+                if (e.Attribute("Height") != null) p.Height = (int)e.Attribute("Height");
+                p.Visibility = (bool)e.Attribute("Visible") ? DockVisibility.Visible : DockVisibility.Hidden;
             }
         }
     }

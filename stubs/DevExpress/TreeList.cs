@@ -521,6 +521,7 @@ namespace DevExpress.XtraTreeList
             byId.Clear();
             nextId = 0;
             tree.Nodes.Clear();
+            tree.SelectedNode = null; // Mono's tree view keeps a removed node selected
             FocusChanged();
         }
 
