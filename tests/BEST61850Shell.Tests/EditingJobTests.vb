@@ -235,23 +235,31 @@ Public Class EditingJobTests
     <Fact>
     Public Sub DuplicateNamesAreRefusedAndTheDialogStaysOpen()
         WithTwoIeds(Sub(form, ctrl)
+                       ' Once the refusal is answered and the dialog's loop has run on, it must still be open to be cancelled.
                        Dim stillOpen As New List(Of Boolean)
+                       Dim cancelIfOpen = Sub(w As Form, cancel As Button)
+                                              Dim timer As New Windows.Forms.Timer With {.Interval = 100}
+                                              AddHandler timer.Tick, Sub()
+                                                                         timer.Dispose()
+                                                                         stillOpen.Add(w.Visible)
+                                                                         If w.Visible Then cancel.PerformClick()
+                                                                     End Sub
+                                              timer.Start()
+                                          End Sub
                        Dim refusals = WhileOpen(Sub() Press(form, form.tabDataset, form.btnAddDataset),
                                                 Sub(w)
                                                     Dim d = CType(w, Dataset)
                                                     d.txtDatasetName.Text = "GOOSEDS"
                                                     d.btnAddToList.PerformClick()
                                                     d.btnAddDataset.PerformClick()
-                                                    stillOpen.Add(d.Visible)
-                                                    If d.Visible Then d.BeginInvoke(New Action(AddressOf d.btnCancel.PerformClick))
+                                                    cancelIfOpen(d, d.btnCancel)
                                                 End Sub)
                        refusals.AddRange(WhileOpen(Sub() Press(form, form.tabPublishedIEDGoose, form.btnAddPublishedGoose),
                                                    Sub(w)
                                                        Dim p = CType(w, PublishedGoose)
                                                        p.txtGSEControlName.Text = "GOOSE1"
                                                        p.btnAdd.PerformClick()
-                                                       stillOpen.Add(p.Visible)
-                                                       If p.Visible Then p.BeginInvoke(New Action(AddressOf p.btnCancel.PerformClick))
+                                                       cancelIfOpen(p, p.btnCancel)
                                                    End Sub))
                        WhileOpen(Sub() Press(form, form.tabReportControl, form.btnAddReportControl), Sub(w) CType(w, ReportControl).btnAddReportControl.PerformClick())
                        refusals.AddRange(WhileOpen(Sub() Press(form, form.tabReportControl, form.btnAddReportControl),
@@ -259,8 +267,7 @@ Public Class EditingJobTests
                                                        Dim r = CType(w, ReportControl)
                                                        r.txtName.Text = "brcb1"
                                                        r.btnAddReportControl.PerformClick()
-                                                       stillOpen.Add(r.Visible)
-                                                       If r.Visible Then r.BeginInvoke(New Action(AddressOf r.btnCancel.PerformClick))
+                                                       cancelIfOpen(r, r.btnCancel)
                                                    End Sub))
                        Assert.Equal({"Add New Dataset", "Dataset Name Error", "Add New Published GOOSE", "GOOSE Control Name Error",
                                      "Add New Report Control", "Report Control Name Error"}, refusals)
