@@ -54,13 +54,20 @@ Public Class ToolsJobTests
     End Sub
 
     <Fact>
-    Public Sub PanelCloseBoxUnchecksTheViewItemWhichShowsItAgain()
+    Public Sub PanelCloseBoxUnchecksTheViewItemWhichShowsItAgainAsDefaultLayoutDoes()
         WithMainForm(Sub(form, controller)
                          form.uiStatusPanel.HideImmediately() ' what its close box does
                          Assert.False(form.uiViewStatus.Checked)
                          MenuItem(form, "View", "Status").PerformClick()
                          Assert.Equal(DevExpress.XtraBars.Docking.DockVisibility.Visible, form.uiStatusPanel.Visibility)
                          Assert.True(form.uiStatusPanel.Visible)
+
+                         ' Default Layout shows and sizes the panels as its layout file says.
+                         form.uiWorkSpacePanel.HideImmediately()
+                         form.uiStatusPanel.Height = 40
+                         MenuItem(form, "View", "Default Layout").PerformClick()
+                         Assert.True(form.uiViewWorkSpace.Checked)
+                         Assert.Equal({218, 159}, {form.uiWorkSpacePanel.Width, form.uiStatusPanel.Height})
                      End Sub, close:=True)
     End Sub
 

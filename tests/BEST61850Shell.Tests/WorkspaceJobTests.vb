@@ -111,6 +111,11 @@ Public Class WorkspaceJobTests
                          form.tlstXmlFileView.FocusedNode = ied
                          Dim attributes As DataTable = CType(form.dgvAttributes.DataSource, DataTable)
                          Assert.Contains(attributes.Rows.Cast(Of DataRow)(), Function(r) r(0).ToString() = "name" AndAlso r(1).ToString() = "REL1")
+                         ' Another IED shows its own tree, and the attributes of that tree's first node.
+                         form.uiWorkSpaceTreeList.FocusedNode = AddSCL(controller, "BE1-11.icd")
+                         Assert.Same(form.tlstXmlFileView.Nodes(0), form.tlstXmlFileView.FocusedNode)
+                         Assert.DoesNotContain(CType(form.dgvAttributes.DataSource, DataTable).Rows.Cast(Of DataRow)(), Function(r) r(1).ToString() = "REL1")
+                         form.uiWorkSpaceTreeList.FocusedNode = node
 
                          Answer("Save As", "Save", saved)
                          controller.ExportCurrentNode(node, SCLManager.IEDType.Workspace, SCLManager.TemplateType.None)
