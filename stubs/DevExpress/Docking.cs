@@ -83,6 +83,7 @@ namespace DevExpress.XtraBars.Docking
                 base.Dock = value == DockingStyle.Top ? DockStyle.Top : value == DockingStyle.Bottom ? DockStyle.Bottom
                     : value == DockingStyle.Left ? DockStyle.Left : value == DockingStyle.Right ? DockStyle.Right
                     : value == DockingStyle.Fill ? DockStyle.Fill : DockStyle.None;
+                if (Splitter != null) Splitter.Dock = base.Dock;
             }
         }
 
@@ -178,7 +179,6 @@ namespace DevExpress.XtraBars.Docking
                 var p = RootPanels[(string)e.Attribute("Name")];
                 if (p == null) continue;
                 p.Dock = (DockingStyle)Enum.Parse(typeof(DockingStyle), (string)e.Attribute("Dock"));
-                if (p.Splitter != null) p.Splitter.Dock = ((Control)p).Dock;
                 if (e.Attribute("Width") != null) p.Width = (int)e.Attribute("Width");
                 if (e.Attribute("Height") != null) p.Height = (int)e.Attribute("Height");
                 p.Visibility = (bool)e.Attribute("Visible") ? DockVisibility.Visible : DockVisibility.Hidden;
