@@ -213,6 +213,8 @@ namespace DevExpress.XtraEditors
             Properties.Changed = () => DropDownStyle = Properties.TextEditStyle == TextEditStyles.Standard ? ComboBoxStyle.DropDown : ComboBoxStyle.DropDownList;
         }
         public RepositoryItemComboBox Properties { get; }
+        /// <summary>An index outside the list selects nothing instead of throwing.</summary>
+        public new int SelectedIndex { get { return base.SelectedIndex; } set { base.SelectedIndex = value >= 0 && value < Items.Count ? value : -1; } }
         public object EditValue
         {
             get { return SelectedItem ?? (DropDownStyle == ComboBoxStyle.DropDownList ? null : Text); }

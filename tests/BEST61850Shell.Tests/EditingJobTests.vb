@@ -233,7 +233,7 @@ Public Class EditingJobTests
     End Sub
 
     <Fact>
-    Public Sub DuplicateNamesAreRefusedAndTheDialogStaysOpen()
+    Public Sub DuplicateNamesAndBlankDatasetsAreRefusedAndTheDialogStaysOpen()
         WithTwoIeds(Sub(form, ctrl)
                        ' Once the refusal is answered and the dialog's loop has run on, it must still be open to be cancelled.
                        Dim stillOpen As New List(Of Boolean)
@@ -275,6 +275,30 @@ Public Class EditingJobTests
                        Assert.Single(Cells(form.gvDataset, "Name").Where(Function(n) n = "GOOSEDS"))
                        Assert.Equal({"GOOSE1"}, Cells(form.gvPublishedGoose, "CBName"))
                        Assert.Equal({"brcb1"}, Cells(form.gvReportControls, "Name"))
+
+                       ' With every dataset removed, both dialogs open with an empty Dataset and refuse Add as blank.
+                       For Each removal In {(form.gvReportControls, form.tabReportControl, form.btnRemoveReportControl),
+                                            (form.gvPublishedGoose, form.tabPublishedIEDGoose, form.btnRemovePublishedGoose),
+                                            (form.gvDataset, form.tabDataset, form.btnRemoveDataset)}
+                           While removal.Item1.RowCount > 0
+                               removal.Item1.FocusedRowHandle = 0
+                               Press(form, removal.Item2, removal.Item3)
+                           End While
+                       Next
+                       refusals = WhileOpen(Sub() Press(form, form.tabPublishedIEDGoose, form.btnAddPublishedGoose),
+                                            Sub(w)
+                                                Dim p = CType(w, PublishedGoose)
+                                                p.btnAdd.PerformClick()
+                                                cancelIfOpen(p, p.btnCancel)
+                                            End Sub)
+                       refusals.AddRange(WhileOpen(Sub() Press(form, form.tabReportControl, form.btnAddReportControl),
+                                                   Sub(w)
+                                                       Dim r = CType(w, ReportControl)
+                                                       r.btnAddReportControl.PerformClick()
+                                                       cancelIfOpen(r, r.btnCancel)
+                                                   End Sub))
+                       Assert.Equal({"Add New Published GOOSE", "Missing Field", "Add New Report Control", "Missing Field"}, refusals)
+                       Assert.Equal({True, True, True, True, True}, stillOpen)
                    End Sub)
     End Sub
 End Class
