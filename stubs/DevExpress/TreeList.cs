@@ -643,10 +643,9 @@ namespace DevExpress.XtraTreeList
             }
         }
 
-        /// <summary>Previews a print of the rows as they are shown, one line a row.</summary>
-        /// <summary>Shows the visible rows as Letter pages (100 dpi, one-inch margins) in a preview window whose
-        /// Print button sends them to the printer. Mono's own preview needs an installed printer even to draw the
-        /// pages, so they are drawn on bitmaps here.</summary>
+        /// <summary>Previews a print of the rows as they are shown, one line a row, on Letter pages (100 dpi,
+        /// one-inch margins) in a preview window whose Print button sends them to the printer. Mono's own preview
+        /// needs an installed printer even to draw the pages, so they are drawn on bitmaps here.</summary>
         public void ShowPrintPreview()
         {
             var lines = new List<string>();
