@@ -285,7 +285,14 @@ namespace Basler.Communication.BinaryProtocol
                                 sentPackets.Add(sentPacket);
                             }
                         }
-                        if (tempPacket == null)
+                        if (tempPacket == null && DateTime.Now - recPacket.timestamp > new TimeSpan(0, 0, 60))
+                        {
+                            // A received packet left unmatched this long is counted with a zero
+                            // reply time.
+                            tempPacket = recPacket.packet;
+                            receivedPackets.Remove(recPacket);
+                        }
+                        else if (tempPacket == null)
                         {
                             received++;
                         }
