@@ -29,6 +29,33 @@ public class PacketTests
         Assert.Empty(back.KVPs[1].Value);
     }
 
+    /// <summary>
+    /// A continuation's first entry extends the last entry, also where its key stands earlier too;
+    /// into a packet with no entries, each entry is added as it comes, key 0 included.
+    /// </summary>
+    [Fact]
+    public void CombineContinuesTheLastEntryAndFillsAnEmptyPacket()
+    {
+        BinaryPacket p = new BinaryPacket();
+        p.AddKVP(new KeyValuePair(5000, new byte[] { 1 }));
+        p.AddKVP(new KeyValuePair(5001, new byte[] { 2 }));
+        p.AddKVP(new KeyValuePair(5000, new byte[] { 3 }));
+        BinaryPacket next = new BinaryPacket();
+        next.AddKVP(new KeyValuePair(5000, new byte[] { 4 }));
+
+        p.Combine(next);
+
+        Assert.Equal(new byte[] { 1 }, p.KVPs[0].Value);
+        Assert.Equal(new byte[] { 3, 4 }, p.KVPs[2].Value);
+
+        BinaryPacket empty = new BinaryPacket();
+        next = new BinaryPacket();
+        next.AddKVP(new KeyValuePair(0, new byte[] { 5 }));
+        empty.Combine(next);
+
+        Assert.Equal(new byte[] { 5 }, empty.KVPs.Single().Value);
+    }
+
     [Fact]
     public void ErrorPacketCarriesCodeAndKey()
     {

@@ -138,8 +138,8 @@ namespace Basler.Communication.BinaryProtocol
             Header.RequestFlag |= packet.Header.RequestFlag;
             Header.ResponseFlag |= packet.Header.ResponseFlag;
 
-            // With no existing entries, lastKey stays 0, and only a first incoming entry whose key
-            // is 0 is routed to the merge branch.
+            // With no existing entries, lastKey stays 0, and the entry count check below keeps
+            // every incoming entry out of the merge branch.
             UInt32 lastKey = 0;
 
             if(KVPcount > 0)
@@ -155,17 +155,17 @@ namespace Basler.Communication.BinaryProtocol
                 // Only the first incoming entry may continue the last existing one, because a
                 // value split across network packets ends one packet and starts the next. Later
                 // matches are appended as separate entries.
-                if (lastKey == newkvp.Key && firstKey != false)
+                if (lastKey == newkvp.Key && firstKey != false && KVPcount > 0)
                 {
-                    // The entry is found through the indexer, which returns the first entry with
-                    // this key and not necessarily the last one.
-                    int origlen = this[newkvp.Key].Value.Length;
+                    // The entry continued is the last existing entry, even when its key appears
+                    // earlier in the list.
+                    int origlen = KVPs[KVPcount - 1].Value.Length;
                     // Array.Resize swaps in a new array through ref, so Value must be a field.
                     // Anything still holding the old array keeps the shorter bytes. For example, 4
                     // existing bytes plus 3 new bytes give a 7-byte array with the new bytes at
                     // offsets 4 to 6.
-                    Array.Resize(ref this[newkvp.Key].Value, origlen + newkvp.Value.Length);
-                    Array.Copy(newkvp.Value, 0, this[newkvp.Key].Value, origlen, newkvp.Value.Length);
+                    Array.Resize(ref KVPs[KVPcount - 1].Value, origlen + newkvp.Value.Length);
+                    Array.Copy(newkvp.Value, 0, KVPs[KVPcount - 1].Value, origlen, newkvp.Value.Length);
                 }
                 else // if not, add the key
                 {
