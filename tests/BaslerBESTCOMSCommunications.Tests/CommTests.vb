@@ -84,15 +84,15 @@ Public Class CommTests
 
     <Fact>
     Public Sub AConnectionWhereNothingListensIsReportedAsFailed()
-        Dim reported As DisconnectedEventArgs = Nothing
+        Dim reported As Basler.BESTCOMS.Communications.ErrorEventArgs = Nothing
         Using comm As New Comm(IConnection.ConnectionMethod.Ethernet, New DeviceDirectory With {.IPAddress = "127.0.0.1", .IPPort = FreePort().ToString})
-            AddHandler comm.OnDisconnected, Sub(e) reported = e
+            AddHandler comm.OnError, Sub(e) reported = e
             comm.Initialize(New CommMetrics, 0, False)
             comm.Connect()
             Assert.False(comm.IsOpen)
             Assert.Equal("", comm.GetModelName)
         End Using
         Assert.NotNull(reported)
-        Assert.False(reported.Requested)
+        Assert.Equal("Failed connecting to device.", reported.Description)
     End Sub
 End Class

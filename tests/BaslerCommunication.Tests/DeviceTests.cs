@@ -55,14 +55,14 @@ public class DeviceTests : IDisposable
     }
 
     [Fact]
-    public void ConnectWhereNothingListensLeavesItDisconnected()
+    public void ConnectWhereNothingListensThrowsAndLeavesItDisconnected()
     {
         TcpListener free = new TcpListener(IPAddress.Loopback, 0);
         free.Start();
         int port = ((IPEndPoint)free.LocalEndpoint).Port;
         free.Stop();
 
-        conn.Connect(IPAddress.Loopback, port);
+        Assert.Throws<ConnectionException>(() => conn.Connect(IPAddress.Loopback, port));
 
         Assert.False(conn.IsConnected);
         Assert.Equal(string.Empty, conn.ModelName());

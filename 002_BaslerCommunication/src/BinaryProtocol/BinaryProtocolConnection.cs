@@ -864,7 +864,7 @@ namespace Basler.Communication.BinaryProtocol
 
                 Thread.Sleep(100);
 
-                if (_client == null)
+                if (_client == null || !IsConnected)
                 {
                     throw new ConnectionException(ConnectionException.Reason.Unknown);
                 }
@@ -872,7 +872,12 @@ namespace Basler.Communication.BinaryProtocol
                 if (ForceSecure)
                 {
                     X509Certificate cert;
-                    _client.GoSecure("a", true, out cert);
+                    SecurityState state = _client.GoSecure(Address.ToString(), false, out cert);
+                    if (state != SecurityState.Secure)
+                    {
+                        _client.Close();
+                        throw new ConnectionException(ConnectionException.Reason.Unknown, "Secure connection could not be established");
+                    }
                 }
                 else if (connected)
                 {
@@ -917,7 +922,7 @@ namespace Basler.Communication.BinaryProtocol
 
                 Thread.Sleep(100);
 
-                if (_client == null)
+                if (_client == null || !IsConnected)
                 {
                     throw new ConnectionException(ConnectionException.Reason.Unknown);
                 }
