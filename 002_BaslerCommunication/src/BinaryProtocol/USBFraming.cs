@@ -144,7 +144,7 @@ namespace Basler.Communication.BinaryProtocol
             while ((this._retransmit_count++ < MAX_RETRANSMIT) && !(this._writehandle.WaitOne(ACK_TIMEOUT)));
 
             // Check whether writing was acknowledged.
-            if (this._retransmit_count < MAX_RETRANSMIT)
+            if (this._retransmit_count <= MAX_RETRANSMIT)
             {
                 this._retransmit_count = 0;
                 return true;
@@ -210,8 +210,11 @@ namespace Basler.Communication.BinaryProtocol
                 if (this._dataqueue.Count < size)
                     return -1;
 
-                for (int i = 0; i < size; i++)
-                    buffer[i + offset] = this._dataqueue.Dequeue();
+                lock (this._dataqueue)
+                {
+                    for (int i = 0; i < size; i++)
+                        buffer[i + offset] = this._dataqueue.Dequeue();
+                }
 
                 return size;
             }
@@ -246,8 +249,11 @@ namespace Basler.Communication.BinaryProtocol
                                         if ((sequence == this._readseq) && (data != null))
                                         {
                                             this._readseq = (this._readseq == 0) ? 1 : 0;
-                                            for (int i = 0; i < data.Length; i++)
-                                                this._dataqueue.Enqueue(data[i]);
+                                            lock (this._dataqueue)
+                                            {
+                                                for (int i = 0; i < data.Length; i++)
+                                                    this._dataqueue.Enqueue(data[i]);
+                                            }
                                             this._readhandle.Set();
                                         }
 
