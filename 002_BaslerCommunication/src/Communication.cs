@@ -335,11 +335,10 @@ namespace Basler.Communication
                     // Attempt to send the buffer
                     LowLevelWrite(frame, 0, frame.Length);
 
-                    // _retransmit_count++ is evaluated first, so the loop runs the wait at most
-                    // three times. An ack on the third wait leaves the count at 3 and still fails
-                    // the check below.
-                    while (_retransmit_count++ < Framing.MAX_RETRANSMIT &&
-                        !_writehandle.WaitOne(_ackTimeout))
+                    // The count grows only after a failed wait, so the loop runs the wait at most
+                    // three times and an ack on any of them passes the check below.
+                    while (!_writehandle.WaitOne(_ackTimeout) &&
+                        ++_retransmit_count < Framing.MAX_RETRANSMIT)
                     {
                         // Retry on failure to receive ack
                         log.Info("Retransmit frame");
@@ -470,10 +469,13 @@ namespace Basler.Communication
                             throw new TimeoutException("Timeout In Framing Read");
                         }
                         // Put the bytes in the queue into the buffer
-                        for (int i = 0; i < size; i++)
+                        lock (_dataqueue)
                         {
-                            // _dataqueue is written from the receive thread without _readlock.
-                            buffer[i + offset] = _dataqueue.Dequeue();
+                            for (int i = 0; i < size; i++)
+                            {
+                                // The receive thread writes _dataqueue under this lock, not under _readlock.
+                                buffer[i + offset] = _dataqueue.Dequeue();
+                            }
                         }
                         return size;
                     }
@@ -528,9 +530,12 @@ namespace Basler.Communication
                                         {
                                             _readseq = (_readseq == 0) ? 1 : 0;
                                             // Parse the data into the queue
-                                            for (i = 0; i < data.Length; i++)
+                                            lock (_dataqueue)
                                             {
-                                                _dataqueue.Enqueue(data[i]);
+                                                for (i = 0; i < data.Length; i++)
+                                                {
+                                                    _dataqueue.Enqueue(data[i]);
+                                                }
                                             }
                                         }
                                         // Send the ack frame regardless
