@@ -188,6 +188,7 @@ namespace Basler.Communication
                 _sendThread.IsBackground = true;
                 _sendThread.Start(); // Send in seperate thread so can time it out (UDP is infinite timeout)
                 _currentTime = 0;
+                _isFinished = false;
                 multiCastTimer.Start();
                 do // Loop until the timer expires in a different thread and this method notices _isFinished is true
                 {
@@ -430,6 +431,7 @@ namespace Basler.Communication
                 _sendThread.IsBackground = true;
                 _sendThread.Start(); // Send in seperate thread so can time it out (UDP is infinite timeout)
                 _currentTime = 0;
+                _isFinished = false;
                 multiCastTimer.Start();
                 do // Loop until the timer expires in a different thread and this method notices _isFinished is true
                 {
