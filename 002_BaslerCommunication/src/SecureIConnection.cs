@@ -89,6 +89,7 @@ namespace Basler.Communication
             {
                 SecureStream2.Close();
             }
+            SecureStream2 = null;
             _secondSecureStream = false;
         }
 
@@ -96,6 +97,7 @@ namespace Basler.Communication
         {
             cert = null;
             last_cert = null;
+            last_error = SslPolicyErrors.None;
             last_chain_satus = X509ChainStatusFlags.NoError;
 
             if (!this.InterfaceSupportSecure() || (IsSecure() && !_secondSecureStream || SecureStream2 != null))
