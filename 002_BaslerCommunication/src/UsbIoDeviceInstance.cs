@@ -212,6 +212,13 @@ namespace Basler.Communication
             _handlePNPEvent = handlePNPEvent;
             _device = new USBIOInterface3Class();
             _handleReadComplete = handleReadEvent;
+            _device.ReadComplete += ReadComplete_Handler;
+            _device.WriteComplete += WriteComplete_Handler;
+            _device.WriteStatusAvailable += WriteStatusAvailable_Handler;
+            if (_handlePNPEvent) {
+                _device.PnPAddNotification += PnPAddNotification_Handler;
+                _device.PnPRemoveNotification += PnPRemoveNotification_Handler;
+            }
         }
 
         public int EnumerateDevices(string SymbolicName)

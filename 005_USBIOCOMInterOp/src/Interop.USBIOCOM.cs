@@ -252,10 +252,18 @@ namespace USBIOCOMInterOp
 
     /// <summary>
     /// The driver's co-class. Created as its COM server; with no COM here the stand-in server
-    /// (stubs/BEUSBIOCOM) serves it.
+    /// (stubs/BEUSBIOCOM) serves it. Its events are the driver's; the stand-in finds no device, so
+    /// none is raised.
     /// </summary>
     public class USBIOInterface3Class : System.Com.BaslerElectric.BEUSBIOCOM.USBIOInterface3
     {
+        #pragma warning disable 67
+        public event _IUSBIOInterfaceEvents3_ReadCompleteEventHandler ReadComplete;
+        public event _IUSBIOInterfaceEvents3_WriteCompleteEventHandler WriteComplete;
+        public event _IUSBIOInterfaceEvents3_WriteStatusAvailableEventHandler WriteStatusAvailable;
+        public event _IUSBIOInterfaceEvents3_PnPAddNotificationEventHandler PnPAddNotification;
+        public event _IUSBIOInterfaceEvents3_PnPRemoveNotificationEventHandler PnPRemoveNotification;
+        #pragma warning restore 67
     }
 
     /// <summary>
