@@ -162,7 +162,6 @@ namespace Basler.Communication
                 {
                     /* Close the connection if server is trying to connect twice to the same
                      * camera.
-                     * Fix : SFNC 2.0 # 230
                      */
                     if (Connected)
                     {
@@ -373,13 +372,11 @@ namespace Basler.Communication
                 using (log.VerboseCall("LowLevelWrite"))
                 {
                     /* Logging all written data if logging mode is [debug or above].
-                     * Fix : Refer SFNC 2.0 #69, #70, #71, #72.
                      * Added a DebugFomat below which writes {0} when Logging mode is Debug or above.
                      */
                     log.DebugFormat("Write: {0}", NetPortable.GetByteHex(buffer, size, offset));
 
                     /* Synchronizing the port object on which operations like Open() and Close() are performed. 
-                     * Fix : Refer SFNC 2.0 #69, #70, #71.
                      */
                     lock (port)
                     {

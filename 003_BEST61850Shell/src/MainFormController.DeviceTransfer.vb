@@ -215,7 +215,7 @@ Partial Public Class MainFormController
 
 #Region "Private Functions"
 
-    ' Bug fix 2001 - Reset the connected info after done with device
+    ' Reset the connected info after done with device
     Private Sub DisconnectFromDevice()
         'Do all disconnect stuff here
         _commManager.Logout()
@@ -517,7 +517,7 @@ Partial Public Class MainFormController
                                     ' through to the error below.
                                     If _commManager.CheckAccessLevel(ISecurity.AccessLevels.Administrator, curDevRule.EnforceAllCaps(_connectedDeviceCC)) Then
 
-                                        If _commManager.RequestLogOn("<DEVICE_PASSWORD>", "<DEVICE_PASSWORD>", DialogResult.None, Nothing, False) Then '2260 - A Proper initial password needs to be entered when uploading a CID file
+                                        If _commManager.RequestLogOn("<DEVICE_PASSWORD>", "<DEVICE_PASSWORD>", DialogResult.None, Nothing, False) Then 'A Proper initial password needs to be entered when uploading a CID file
                                             If _commManager.SendDataToDevice(getKeysIEDName, sendValuesIEDName, "Restart Device", nameDataTypeList, 5000) Then
                                                 HandleMessages("Device Restarted")
                                                 ' Skips the failure message when the restart command

@@ -4,7 +4,7 @@ Imports DevExpress.XtraTreeList.Nodes
 Imports DevExpress.XtraTreeList.Nodes.Operations
 
 ''' <summary>
-''' https://www.devexpress.com/Support/Center/Question/Details/T252283
+''' Finds a node whose text in the column starts with the given text.
 ''' </summary>
 Public Class TreeListOperationFindNodeByText
     Inherits TreeListOperation
