@@ -23,7 +23,7 @@ Partial Public Class SCLManager
 #End Region
 
 
-#Region "Private Types"
+#Region "Fields and Constants"
 
     Private _cidList As CIDs
     Private _scdList As SCDs
@@ -41,7 +41,7 @@ Partial Public Class SCLManager
     Friend Const BASLER_SUBNETWORK_TYPE As String = "8-MMS"
     Friend Const BASLER_SUBNETWORK_NAME As String = "SubNetworkName"
 
-#End Region 'Private Types
+#End Region 'Fields and Constants
 
 #Region "Constructors/Destructors"
 

@@ -10,7 +10,7 @@ namespace Basler.Communication
     /// </summary>
     internal class UsbIoDeviceInstance : IDisposable {
 
-        #region GRID_PRESET
+        #region Constants, Fields, Events and Types
 
         // Descriptor buffers size
         public const int DEVICE_DESC_SIZE = 18;
@@ -201,7 +201,7 @@ namespace Basler.Communication
         }
         #endregion
 
-        #region GRID_ENDGEN
+        #region Constructor and Device Methods
 
         /// <summary>
         /// Both flags are fixed at construction. The read flag is readonly and decides for the life
