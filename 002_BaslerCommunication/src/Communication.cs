@@ -207,10 +207,9 @@ namespace Basler.Communication
                     }
                     catch (UnauthorizedAccessException e)
                     {
-                        ConnectionException ex = new ConnectionException(
+                        throw new ConnectionException(
                        ConnectionException.Reason.ConnectionInUse,
                        "Could not open Framing Port " + portName, e);
-                        throw ex;
                     }
 
                     // Waits one read-timeout period so the line settles, then drops whatever

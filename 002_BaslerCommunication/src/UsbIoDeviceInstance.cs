@@ -292,8 +292,7 @@ namespace Basler.Communication
 
         public bool GetHighSpeedOperationStatus()
         {
-            bool value = Convert.ToBoolean(_device.IsOperatingAtHighSpeed);
-            return value;
+            return Convert.ToBoolean(_device.IsOperatingAtHighSpeed);
         }
 
         public USBIOCOM_ERR_CODES GetDeviceDescriptor(out byte[] descriptor, ref int size)
@@ -301,8 +300,7 @@ namespace Basler.Communication
             int ErrorCode;
             // The caller's size sets the buffer length. The driver may update size, so callers
             // should read the returned size rather than the array length.
-            byte[] data = new byte[size];
-            byte[] descriptorData = data;
+            byte[] descriptorData = new byte[size];
             _device.GetDeviceDescriptor(ref descriptorData, ref size, out ErrorCode);
             descriptor = descriptorData;
             return (USBIOCOM_ERR_CODES)ErrorCode;
@@ -311,8 +309,7 @@ namespace Basler.Communication
         public USBIOCOM_ERR_CODES GetConfigurationDescriptor(out byte[] descriptor, ref int size)
         {
             int ErrorCode;
-            byte[] data = new byte[size];
-            byte[] descriptorData = data;
+            byte[] descriptorData = new byte[size];
             _device.GetConfigurationDescriptor(ref descriptorData, ref size, 0, out ErrorCode);
             descriptor = descriptorData;
             return (USBIOCOM_ERR_CODES)ErrorCode;
@@ -322,8 +319,7 @@ namespace Basler.Communication
                                                         EndPointIndices index, int langID = 0x409)
         {
             int ErrorCode;
-            byte[] data = new byte[size];
-            byte[] descriptorData = data;
+            byte[] descriptorData = new byte[size];
             // assuming that we have a second interface '0'
             _device.GetDescriptor(ref descriptorData, ref size, 2, (int)USBIOCOM_DESCRIPTOR_TYPE.USBIO_DEVICE_TYPE_ENDPOINT, (int)index, langID, out ErrorCode);
             descriptor = descriptorData;
@@ -338,8 +334,7 @@ namespace Basler.Communication
             // Manufacturer 1, up to SerialNumber 5. Reordering the enum changes which string is
             // requested.
             byte descIndex = Convert.ToByte(index);
-            byte[] data = new byte[size];
-            byte[] descriptorData = data;
+            byte[] descriptorData = new byte[size];
             _device.GetStringDescriptor(ref descriptorData, ref size, descIndex, langID, out ErrorCode);
             descriptor = descriptorData;
             return (USBIOCOM_ERR_CODES)ErrorCode;

@@ -278,11 +278,11 @@ namespace Basler.Communication.BinaryProtocol
                     {
                         int dataReadLength = 0;
                         // Read the header of the packet
-                        int readCount = this._client.Read(packetData, 0, 8);
+                        int readCount = this._client.Read(packetData, 0, BinaryProtocolParser.PACKET_HEADER_SIZE);
 
                         // Update the Read Length and check if there is another packet to receive after this
                         dataReadLength += readCount;
-                        if (readCount < 8)
+                        if (readCount < BinaryProtocolParser.PACKET_HEADER_SIZE)
                         {
                             log.Verbose(string.Format("Read {0} bytes\nPacket Data: {1}", dataReadLength, NetPortable.GetByteHex(packetData, dataReadLength, 0)));
                             packetData = null;
@@ -293,7 +293,7 @@ namespace Basler.Communication.BinaryProtocol
                         CommandHeader tempHeader = BinaryProtocolParser.UnpackHeader(packetData, 0);
                         int packetLength = tempHeader.TotalLength;
 
-                        if (packetLength < 8 || packetLength > packetData.Length)
+                        if (packetLength < BinaryProtocolParser.PACKET_HEADER_SIZE || packetLength > packetData.Length)
                         {
                             log.Error(string.Format("Invalid packet length {0} in header", packetLength));
                             packetData = null;
@@ -301,12 +301,12 @@ namespace Basler.Communication.BinaryProtocol
                         }
 
                         // Read the remainder of the packet
-                        readCount = this._client.Read(packetData, 8, packetLength - 8);
+                        readCount = this._client.Read(packetData, BinaryProtocolParser.PACKET_HEADER_SIZE, packetLength - BinaryProtocolParser.PACKET_HEADER_SIZE);
                         dataReadLength += readCount;
 
                         log.Verbose(string.Format("Read {0} bytes\nPacket Data: {1}", dataReadLength, NetPortable.GetByteHex(packetData, dataReadLength, 0)));
 
-                        if (readCount < packetLength - 8)
+                        if (readCount < packetLength - BinaryProtocolParser.PACKET_HEADER_SIZE)
                         {
                             packetData = null;
                             return;
@@ -477,12 +477,12 @@ namespace Basler.Communication.BinaryProtocol
                                 }
 
                                 log.Debug(string.Format("Sending key {0}\ncurrenPacketLength: {1}\nkvp.Length: {2}\ncurrentOffset: {3}", kvp.Key, currentPacketLength, kvp.Length, currentOffset));
-                                if ((uint)(currentPacketLength + kvp.Length) - currentOffset <= (uint)_max_transmit_size)
+                                if (currentPacketLength + kvp.Length - currentOffset <= (uint)_max_transmit_size)
                                 {
                                     KeyValuePair existingKey = new KeyValuePair();
 
                                     existingKey.Key = kvp.Key;
-                                    existingKey.Value = kvp.GetPartialValue((int)currentOffset, (int)(_max_transmit_size - currentPacketLength));
+                                    existingKey.Value = kvp.GetPartialValue(currentOffset, (int)(_max_transmit_size - currentPacketLength));
 
                                     packet.AddKVP(existingKey);
 
@@ -496,7 +496,7 @@ namespace Basler.Communication.BinaryProtocol
 
                                     existingKey.Key = kvp.Key;
 
-                                    existingKey.Value = kvp.GetPartialValue((int)currentOffset, (int)(_max_transmit_size - 8 - (kvpOptions ? 10 : 6)));
+                                    existingKey.Value = kvp.GetPartialValue(currentOffset, _max_transmit_size - BinaryProtocolParser.PACKET_HEADER_SIZE - (kvpOptions ? BinaryProtocolParser.PACKET_KVP_INFO_W_OPTIONS_SIZE : BinaryProtocolParser.PACKET_KVP_INFO_SIZE));
                                     currentOffset += existingKey.Value.Length;
 
                                     packet.AddKVP(existingKey);
@@ -1472,7 +1472,6 @@ namespace Basler.Communication.BinaryProtocol
         {
             using (log.VerboseCall("ReadAllSettings"))
             {
-                List<KeyValuePair> rtnList = new List<KeyValuePair>();
                 try
                 {
                     if (IsConnected == false)
@@ -1488,9 +1487,7 @@ namespace Basler.Communication.BinaryProtocol
                         throw new TimeoutException();
                     }
 
-                    rtnList = packet.KVPs;
-
-                    return rtnList;
+                    return packet.KVPs;
                 }
                 catch (TimeoutException x)
                 {
@@ -1514,7 +1511,6 @@ namespace Basler.Communication.BinaryProtocol
         {
             using (log.VerboseCall("ReadAllSettings"))
             {
-                List<KeyValuePair> rtnList = new List<KeyValuePair>(0);
                 try
                 {
                     if (IsConnected == false)
@@ -1530,9 +1526,7 @@ namespace Basler.Communication.BinaryProtocol
                         throw new TimeoutException();
                     }
 
-                    rtnList = packet.KVPs;
-
-                    return rtnList;
+                    return packet.KVPs;
                 }
                 catch (TimeoutException x)
                 {
@@ -1563,7 +1557,6 @@ namespace Basler.Communication.BinaryProtocol
                     throw new ArgumentOutOfRangeException();
                 }
 
-                List<KeyValuePair> rtnList = new List<KeyValuePair>(0);
                 try
                 {
                     log.Verbose("Request Metering " + MeteringCommand);
@@ -1579,9 +1572,7 @@ namespace Basler.Communication.BinaryProtocol
                         throw new TimeoutException();
                     }
 
-                    rtnList = packet.KVPs;
-
-                    return rtnList;
+                    return packet.KVPs;
                 }
                 catch (TimeoutException x)
                 {

@@ -89,8 +89,7 @@ namespace Basler.Communication.BinaryProtocol
                 // This could be raised if the port is active in debug or launch and debug with GC turned on.
                 // Really it's an attempt to access a resource the app doesn't have right now, but who else has 
                 // it?
-                ConnectionException newEx = new ConnectionException( ConnectionException.Reason.ConnectionInUse, "Could not open Framing Port " + portName, ex );
-                throw newEx;
+                throw new ConnectionException( ConnectionException.Reason.ConnectionInUse, "Could not open Framing Port " + portName, ex );
 
 
             }
