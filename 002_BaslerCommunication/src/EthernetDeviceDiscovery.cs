@@ -18,7 +18,7 @@ namespace Basler.Communication
         /// <returns>An array of EthernetDiscoveryResponseInfo containing each responding device's information.</returns>
         public static EthernetDiscoveryResponseInfo[] EthernetDiscovery()
         {
-            return EthernetDiscovery(Multicaster.REMOTEADDRESS, 7021, "BASLER_DEVICE_DISCOVERY", 5, 50, false);
+            return EthernetDiscovery(Multicaster.REMOTEADDRESS, Multicaster.PORT, Multicaster.MULTICAST_MESSAGE, Multicaster.TIMEOUT_SEC, Multicaster.TTL, false);
         }
 
         /// <summary>
@@ -30,7 +30,7 @@ namespace Basler.Communication
         /// <returns>An array of EthernetDiscoveryResponseInfo containing each responding device's information.</returns>
         public static EthernetDiscoveryResponseInfo[] EthernetDiscovery(IPAddress LocalAddress)
         {
-            return EthernetDiscovery(LocalAddress, Multicaster.REMOTEADDRESS, 7021, "BASLER_DEVICE_DISCOVERY", 5, 50, false);
+            return EthernetDiscovery(LocalAddress, Multicaster.REMOTEADDRESS, Multicaster.PORT, Multicaster.MULTICAST_MESSAGE, Multicaster.TIMEOUT_SEC, Multicaster.TTL, false);
         }
 
         /// <summary>
@@ -41,7 +41,7 @@ namespace Basler.Communication
         /// <returns>An array of EthernetDiscoveryResponseInfo containing each responding device's information.</returns>
         public static EthernetDiscoveryResponseInfo[] EthernetDiscovery(IPAddress remoteAddress, int port)
         {
-            return EthernetDiscovery(remoteAddress, port, "BASLER_DEVICE_DISCOVERY", 5, 50, false);
+            return EthernetDiscovery(remoteAddress, port, Multicaster.MULTICAST_MESSAGE, Multicaster.TIMEOUT_SEC, Multicaster.TTL, false);
         }
 
         /// <summary>
@@ -53,7 +53,7 @@ namespace Basler.Communication
         /// <returns>An array of EthernetDiscoveryResponseInfo containing each responding device's information.</returns>
         public static EthernetDiscoveryResponseInfo[] EthernetDiscovery(IPAddress localAddress, IPAddress remoteAddress, int port)
         {
-            return EthernetDiscovery(localAddress, remoteAddress, port, "BASLER_DEVICE_DISCOVERY", 5, 50, false);
+            return EthernetDiscovery(localAddress, remoteAddress, port, Multicaster.MULTICAST_MESSAGE, Multicaster.TIMEOUT_SEC, Multicaster.TTL, false);
         }
 
         /// <summary>
@@ -98,7 +98,7 @@ namespace Basler.Communication
         /// <returns>Null. No receive is made.</returns>
         public static ArrayList Multicast(IPAddress remoteAddress, int port, Byte[] message)
         {
-            return Multicast(remoteAddress, port, message, 5, 50);
+            return Multicast(remoteAddress, port, message, Multicaster.TIMEOUT_SEC, Multicaster.TTL);
         }
 
         /// <summary>

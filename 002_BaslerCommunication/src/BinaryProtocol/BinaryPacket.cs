@@ -207,7 +207,7 @@ namespace Basler.Communication.BinaryProtocol
                               + Header.TransactionID.ToString());
 
                 // 0xFFFF is printed as an invalid transaction ID.
-                if(Header.TransactionID == 0xFFFF)
+                if(Header.TransactionID == BinaryProtocolParser.INVALID_PACKET_ID)
                 {
                     ss.Append(" = INVALID ID");
                 }                                                                                           
@@ -236,14 +236,14 @@ namespace Basler.Communication.BinaryProtocol
                                       + Environment.NewLine);
 
                         // A length of 0xFFFF is left out of the text.
-                        if (kvp.Length != 0xFFFF)
+                        if (kvp.Length != BinaryProtocolParser.INVALID_LENGTH)
                         {
                             ss.Append("\t(" + BitConverter.ToString(NetPortable.htons((ushort)kvp.Length)) 
                                           + ") KVP Length = " + kvp.Length.ToString() 
                                           + Environment.NewLine);
                         }
 
-                        if (kvp.Key != 0xFFFFFFFF)
+                        if (kvp.Key != BinaryProtocolParser.INVALID_KEY)
                         {
                             ss.Append("\t(" + BitConverter.ToString(NetPortable.htonl(kvp.Key)) 
                                           + ") Key = " 

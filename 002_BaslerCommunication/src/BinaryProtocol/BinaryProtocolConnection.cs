@@ -1847,7 +1847,7 @@ namespace Basler.Communication.BinaryProtocol
                 packet.Header.TransactionID = NextTransactionID;
                 packet.Header.TotalLength = 0;
                 packet.ClearKVPs();
-                packet.KVPs.Add(new KeyValuePair(5, NetPortable.htonl(1)));
+                packet.KVPs.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.Switch, NetPortable.htonl(1)));
 
                 BinaryPacket rtnPacket = new BinaryPacket();
                 SendPacket(packet, ref rtnPacket, true);
@@ -1859,7 +1859,7 @@ namespace Basler.Communication.BinaryProtocol
                 }
 
                 packet.Header.TransactionID = NextTransactionID;
-                packet.KVPs.Add(new KeyValuePair(5, NetPortable.htonl(2)));
+                packet.KVPs.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.Switch, NetPortable.htonl(2)));
                 SendPacket(packet, ref rtnPacket, false);
 
                 SecurityState state = _client.GoSecure(hostname, IgnoreCertificateErrors, out cert);
@@ -1867,14 +1867,14 @@ namespace Basler.Communication.BinaryProtocol
                 if (state == SecurityState.Secure || IgnoreCertificateErrors)
                 {
                     packet.ClearKVPs();
-                    packet.KVPs.Add(new KeyValuePair(5, NetPortable.htonl(3)));
+                    packet.KVPs.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.Switch, NetPortable.htonl(3)));
                     SendPacket(packet, ref rtnPacket, false);
                 }
                 else
                 {
                     packet.Header.ResponseFlag = CommandHeader.ResponseFlags.ErrorFlag;
                     packet.ClearKVPs();
-                    packet.KVPs.Add(new KeyValuePair(5, NetPortable.htonl(-1)));
+                    packet.KVPs.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.Switch, NetPortable.htonl(-1)));
                     SendPacket(packet, ref rtnPacket, false);
                     _client.RemoveSecure();
                 }
@@ -1909,7 +1909,7 @@ namespace Basler.Communication.BinaryProtocol
                 }
 
                 List<KeyValuePair> kvps = new List<KeyValuePair>();
-                uint key = (uint)(CheckEnabled ? 1 : 0);
+                uint key = CheckEnabled ? (uint)Basler.Communication.BinaryProtocol.SecurityKeys.Enabled : (uint)Basler.Communication.BinaryProtocol.SecurityKeys.Capability;
                 kvps.Add(new KeyValuePair(key));
                 BinaryPacket packet = SendData(Commands.Security, CommandHeader.RequestFlags.Key | CommandHeader.RequestFlags.FinalPacket, kvps, NextTransactionID, timeout);
 

@@ -174,7 +174,7 @@ namespace Basler.Communication.BinaryProtocol
             if ((packet.Header.ResponseFlag & CommandHeader.ResponseFlags.ErrorFlag) == CommandHeader.ResponseFlags.ErrorFlag)
             {
                 // error packets are handled uniquely
-                int current_index = 8;
+                int current_index = PACKET_HEADER_SIZE;
 
                 // The loop ends at whichever is smaller, the header's TotalLength or the valid
                 // byte count.
@@ -295,7 +295,7 @@ namespace Basler.Communication.BinaryProtocol
             else
             {
                 // valid responses
-                int current_index = 8;
+                int current_index = PACKET_HEADER_SIZE;
 
                 // This loop relies only on TotalLength; a TotalLength beyond data.Length is caught
                 // by the per-KVP bounds checks, which throw.
@@ -392,7 +392,7 @@ namespace Basler.Communication.BinaryProtocol
             }
 
             //check for no valid data in packet
-            if (packet.Header.TotalLength < 8)
+            if (packet.Header.TotalLength < PACKET_HEADER_SIZE)
             {
                 throw new IOException();
             }

@@ -854,16 +854,16 @@ namespace Basler.Communication.BinaryProtocol
         /// <returns>the error code from the login returned by the device</returns>
         public int Login(string Username, string Password)
         {
-            // Sends keys 6 and 7 with the user name and password as STRING values, plus key 8 with
+            // Sends the Username and Password keys as STRING values, plus the Login key with
             // an empty value, in one Security request.
             if (!RemoteCommandSupported(Commands.Security))
                 throw new CommandNotSupportedException("The device does not support Security commands");
             List<KeyValuePair> Keys = new List<KeyValuePair>();
-            Keys.Add(new KeyValuePair(6,
+            Keys.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.Username,
                 ConvertBP.ConvertValue(Username, BEType.STRING)));
-            Keys.Add(new KeyValuePair(7,
+            Keys.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.Password,
               ConvertBP.ConvertValue(Password, BEType.STRING)));
-            Keys.Add(new KeyValuePair(8, new byte[0]));
+            Keys.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.Login, new byte[0]));
 
             BinaryPacket result = SendData(Commands.Security, CommandHeader.RequestFlags.None, Keys, NextTransactionID);
 
@@ -904,7 +904,7 @@ namespace Basler.Communication.BinaryProtocol
                 if (!RemoteCommandSupported(Commands.Security))
                     throw new CommandNotSupportedException("The device does not support Security commands");
                 List<KeyValuePair> Keys = new List<KeyValuePair>();
-                Keys.Add(new KeyValuePair(10, new byte[0]));
+                Keys.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.CurrentAccess, new byte[0]));
                 var result = SendData(Commands.Security, CommandHeader.RequestFlags.None, Keys, NextTransactionID);
                 // Unlike Login, a null reply is not checked here and leads to
                 // NullReferenceException.
@@ -923,7 +923,7 @@ namespace Basler.Communication.BinaryProtocol
                 else
                     return (result.KVPcount >= 1) ? (uint)ConvertBP.GetValue
                         (BEType.UINT32,
-                        result.KVPs.Find(x => x.Key == 10).Value)
+                        result.KVPs.Find(x => x.Key == (uint)Basler.Communication.BinaryProtocol.SecurityKeys.CurrentAccess).Value)
                         : 0;
             }
         }
@@ -973,7 +973,7 @@ namespace Basler.Communication.BinaryProtocol
             if (!RemoteCommandSupported(Commands.Security))
                 throw new CommandNotSupportedException("The device does not support Security commands");
             List<KeyValuePair> Keys = new List<KeyValuePair>();
-            Keys.Add(new KeyValuePair(15, new byte[0]));
+            Keys.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.AreSettingsActivated, new byte[0]));
 
             var result = SendData(Commands.Security, CommandHeader.RequestFlags.None, Keys, NextTransactionID);
             // A reply with the error flag set throws, unlike the RangeCheck getter, which returns
@@ -993,7 +993,7 @@ namespace Basler.Communication.BinaryProtocol
             else
                 return (result.KVPcount >= 1) ? ((uint)ConvertBP.GetValue
                         (BEType.UINT32,
-                        result.KVPs.Find(x => x.Key == 15).Value) == 0 ? false : true)
+                        result.KVPs.Find(x => x.Key == (uint)Basler.Communication.BinaryProtocol.SecurityKeys.AreSettingsActivated).Value) == 0 ? false : true)
                         : false;
         }
 
@@ -1007,7 +1007,7 @@ namespace Basler.Communication.BinaryProtocol
                 if (!RemoteCommandSupported(Commands.Security))
                     throw new CommandNotSupportedException("The device does not support Security commands");
                 List<KeyValuePair> Keys = new List<KeyValuePair>();
-                Keys.Add(new KeyValuePair(16, new byte[0]));
+                Keys.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.RangeCheck, new byte[0]));
                 var result = SendData(Commands.Security, CommandHeader.RequestFlags.None, Keys, NextTransactionID);
                 // Errors are hidden and reported as false, so a false result does not prove range
                 // checking is switched off.
@@ -1016,7 +1016,7 @@ namespace Basler.Communication.BinaryProtocol
                 else
                     return (result.KVPcount >= 1) ? ((uint)ConvertBP.GetValue
                         (BEType.UINT32,
-                        result.KVPs.Find(x => x.Key == 16).Value) == 0 ? false : true)
+                        result.KVPs.Find(x => x.Key == (uint)Basler.Communication.BinaryProtocol.SecurityKeys.RangeCheck).Value) == 0 ? false : true)
                         : false;
             }
             set
@@ -1024,7 +1024,7 @@ namespace Basler.Communication.BinaryProtocol
                 if (!RemoteCommandSupported(Commands.Security))
                     throw new CommandNotSupportedException("The device does not support Security commands");
                 List<KeyValuePair> Keys = new List<KeyValuePair>();
-                Keys.Add(new KeyValuePair(16,
+                Keys.Add(new KeyValuePair((uint)Basler.Communication.BinaryProtocol.SecurityKeys.RangeCheck,
                     ConvertBP.ConvertValue(value == true ? "1" : "0", BEType.UINT32)));
                 var result = SendData(Commands.Security, CommandHeader.RequestFlags.None, Keys, NextTransactionID);
                 if (result.Header.ResponseFlag.HasFlag(CommandHeader.ResponseFlags.ErrorFlag))
