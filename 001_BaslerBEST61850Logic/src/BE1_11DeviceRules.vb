@@ -619,24 +619,24 @@ Public Class BE1_11DeviceRules
     End Sub
 
     ''' <summary>
-    ''' found ends True only when no DO named FltLoop exists, and only in that case is a FltLoop DO
+    ''' missing ends True only when no DO named FltLoop exists, and only in that case is a FltLoop DO
     ''' of type "ENS" appended. A return of False means FltLoop was already present.
     ''' </summary>
     Private Function AddMissingFltLoopDO(ByVal node As tLNodeType) As Boolean
-        Dim found As Boolean = True
+        Dim missing As Boolean = True
 
         For Each do_x As tDO In node.DO
             If do_x.name.ToUpper = "FLTLOOP" Then
-                found = False
+                missing = False
             End If
         Next
 
-        If found = True Then
+        If missing = True Then
             Dim missingDO As New tDO() With {.name = "FltLoop", .type = "ENS"}
             node.DO.Add(missingDO)
         End If
 
-        Return found
+        Return missing
     End Function
 
     Private Sub UpdateFltLoopEnumValName(ByVal dataTypes As tDataTypeTemplates)

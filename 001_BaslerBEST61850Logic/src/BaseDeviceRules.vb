@@ -267,11 +267,11 @@ Public MustInherit Class BaseDeviceRules
             For x = 0 To server.LDevice(0).LN.Count() - 1
                 Dim ln As tLN = server.LDevice(0).LN(x)
                 If ln.lnClass = lnClass AndAlso ln.inst = inst Then
-                    Dim continueSearch As Boolean = False
+                    Dim found As Boolean = False
                     ' The matching LN must have a DOI collection. Unlike the remove method, a
                     ' Nothing DOI is not skipped here, and Count() on it throws.
                     For y = 0 To ln.DOI.Count() - 1
-                        continueSearch = False ' If we found the matching doi
+                        found = False ' If we found the matching doi
                         Dim doi1 As tDOI = ln.DOI(y)
                         If doi1.name = doi Then
                             ' The DOI is kept even when the SDI is not found in it. The
@@ -279,7 +279,7 @@ Public MustInherit Class BaseDeviceRules
                             ' DOI.
                             alteredDOI = server.LDevice(0).LN(x).DOI(y)
                             If String.IsNullOrWhiteSpace(sdi) Then
-                                continueSearch = True ' We found what we are looking for, should be the doi expected
+                                found = True ' We found what we are looking for, should be the doi expected
                             Else
                                 If doi1.Items Is Nothing = False Then
                                     ' Look for it in the sdi list
@@ -288,7 +288,7 @@ Public MustInherit Class BaseDeviceRules
                                         ' must be a tSDI. A tDAI here makes the CType throw.
                                         If doi1.Items(z) Is Nothing = False AndAlso CType(doi1.Items(z), tSDI).name = sdi Then ' we have an sdi match
                                             alteredSDI = CType(doi1.Items(z), tSDI)
-                                            continueSearch = True
+                                            found = True
                                             Exit For
                                         End If
                                     Next
@@ -296,7 +296,7 @@ Public MustInherit Class BaseDeviceRules
                             End If
                         End If
                         doi1 = Nothing
-                        If continueSearch Then
+                        If found Then
                             Exit For
                         End If
                     Next
@@ -571,11 +571,11 @@ Public MustInherit Class BaseDeviceRules
                     For y = 0 To ln.DOI.Count() - 1
                         ' This flag is set only when a DOI or SDI was removed, and it ends the
                         ' search.
-                        Dim [continue] As Boolean = False ' True if DAI/SDI is removed at the end of the for loop
+                        Dim removed As Boolean = False ' True if DAI/SDI is removed at the end of the for loop
                         If ln.DOI(y).name = doi Then
                             If String.IsNullOrWhiteSpace(sdi) Then
                                 server.LDevice(0).LN(x).DOI.RemoveAt(y)
-                                [continue] = True
+                                removed = True
                             Else
                                 For z = 0 To ln.DOI(y).Items.Count() - 1
                                     ' When sdi is given, this DOI's Items must not be Nothing
@@ -583,12 +583,12 @@ Public MustInherit Class BaseDeviceRules
                                     ' throws.
                                     If CType(ln.DOI(y).Items(z), tSDI).name = sdi Then
                                         server.LDevice(0).LN(x).DOI(y).Items.RemoveAt(z)
-                                        [continue] = True
+                                        removed = True
                                         Exit For
                                     End If
                                 Next
                             End If
-                            If [continue] Then
+                            If removed Then
                                 ' The sdi test is needed here. When sdi is empty, the DOI at
                                 ' index y was already removed above, so DOI(y) now names the
                                 ' next DOI, which must not be tested or removed.

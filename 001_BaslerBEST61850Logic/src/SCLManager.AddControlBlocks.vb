@@ -184,8 +184,8 @@ Partial Public Class SCLManager
                         ' reports the count the block would reach: with 4 present it reads
                         ' "count (5) ... maximum allowed (4)". The check runs before the
                         ' ReDim, so a refused block leaves the GSE array as it was.
-                        If numGse >= 4 Then
-                            RaiseEvent SCLError($"{NameOf(LN0.GSEControl)} count ({numGse + 1}) for IED {cidName} is over the maximum allowed ({4}).")
+                        If numGse >= CIDValidation.MAX_GSECONTROL_ALLOWED Then
+                            RaiseEvent SCLError($"{NameOf(LN0.GSEControl)} count ({numGse + 1}) for IED {cidName} is over the maximum allowed ({CIDValidation.MAX_GSECONTROL_ALLOWED}).")
                             Return False
                         End If
 

@@ -187,9 +187,9 @@ Partial Public Class SCLManager
                                             ' block with no matching dataset still appears in
                                             ' gcList.
                                             If ds.name = gc.datSet Then
-                                                Dim dgdd As New List(Of GoosePublishDataDetails)
+                                                Dim publishDetails As New List(Of GoosePublishDataDetails)
                                                 For Each fcda As tFCDA In ds.FCDA
-                                                    dgdd.Add(New GoosePublishDataDetails(gc.datSet, fcda.ldInst, fcda.prefix, fcda.lnClass, fcda.lnInst, fcda.doName, fcda.daName, fcda.fc.ToString))
+                                                    publishDetails.Add(New GoosePublishDataDetails(gc.datSet, fcda.ldInst, fcda.prefix, fcda.lnClass, fcda.lnInst, fcda.doName, fcda.daName, fcda.fc.ToString))
                                                 Next
 
                                                 'Data will be here
@@ -197,7 +197,7 @@ Partial Public Class SCLManager
                                                 ' This value is used when no GSE matches, or when
                                                 ' the matching GSE has no MaxTime. Otherwise the GSE
                                                 ' MaxTime is stored here.
-                                                Dim minTime As Decimal = 65536 'default to max value
+                                                Dim maxTime As Decimal = CIDValidation.GOOSE_MAX_TIME_MAX 'default to max value
                                                 Dim foundGSE As Boolean = False
                                                 If cid.SCL.Communication Is Nothing = False Then
                                                     For Each sub1 As tSubNetwork In cid.SCL.Communication.SubNetwork
@@ -208,15 +208,15 @@ Partial Public Class SCLManager
                                                             ' both loops.
                                                             If ap.iedName = cid.SCL.IED(0).name Then
                                                                 If ap.GSE Is Nothing = False Then
-                                                                    For Each ap2 As tGSE In ap.GSE
-                                                                        If ap2.ldInst = ld.inst AndAlso _
-                                                                            ap2.cbName = gc.name Then
+                                                                    For Each gse As tGSE In ap.GSE
+                                                                        If gse.ldInst = ld.inst AndAlso _
+                                                                            gse.cbName = gc.name Then
                                                                             ' If no GSE matches, subNetworkAddress keeps the
                                                                             ' values it was constructed with.
-                                                                            SetSubNetworkAddress(subNetworkAddress, ap2.Address)
+                                                                            SetSubNetworkAddress(subNetworkAddress, gse.Address)
 
-                                                                            If ap2.MaxTime Is Nothing = False Then
-                                                                                minTime = ap2.MaxTime.Value
+                                                                            If gse.MaxTime Is Nothing = False Then
+                                                                                maxTime = gse.MaxTime.Value
                                                                             End If
 
                                                                             foundGSE = True
@@ -237,7 +237,7 @@ Partial Public Class SCLManager
                                                     ' GooseControlData but no GoosePublishData.
                                                     gpList.Add(New GoosePublishData(gc.name, gc.datSet, gc.confRev.ToString, _
                                                                                     subNetworkAddress.appId, gc.appID, subNetworkAddress.macAddress, _
-                                                                                    subNetworkAddress.vLanID, subNetworkAddress.vLanPriority, dgdd, minTime))
+                                                                                    subNetworkAddress.vLanID, subNetworkAddress.vLanPriority, publishDetails, maxTime))
 
                                                     'exit for loop (no need to continue search)
                                                     Exit For
@@ -252,14 +252,14 @@ Partial Public Class SCLManager
                             'get dataset
                             If ld.LN0.DataSet Is Nothing = False Then
                                 For Each ds As tDataSet In ld.LN0.DataSet
-                                    Dim dataSetIED As New List(Of DatasetDataDetails)
+                                    Dim datasetDetails As New List(Of DatasetDataDetails)
                                     For Each fcda As tFCDA In ds.FCDA
                                         ' ldInst here comes from the logical device, while
                                         ' GoosePublishDataDetails above takes fcda.ldInst.
-                                        dataSetIED.Add(New DatasetDataDetails(ld.inst, New LogicalNodeData(Nothing, fcda.lnClass, fcda.prefix, fcda.lnInst), _
+                                        datasetDetails.Add(New DatasetDataDetails(ld.inst, New LogicalNodeData(Nothing, fcda.lnClass, fcda.prefix, fcda.lnInst), _
                                                                    fcda.doName, fcda.daName, fcda.fc.ToString))
                                     Next
-                                    datasetList.Add(New DatasetData(ds.name, ds.desc, dataSetIED))
+                                    datasetList.Add(New DatasetData(ds.name, ds.desc, datasetDetails))
                                 Next
                             End If
 

@@ -77,7 +77,7 @@ Partial Public Class SCLManager
     ''' <remarks></remarks>
     Public Shared ReadOnly Property MAX_GOOSE_PACKET_SIZE_BYTES As Integer
         Get
-            Return 1400
+            Return CIDValidation.MAX_GOOSE_PACKET_SIZE_BYTES
         End Get
     End Property
 

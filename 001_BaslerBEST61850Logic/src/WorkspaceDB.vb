@@ -62,7 +62,7 @@ Friend Class WorkspaceDB
 		' The version is read in both modes, but only Open mode rejects files above version 2.
 		ReadWorkSpaceVersion()
 
-		If mode = DBMode.Open AndAlso _workSpaceVersion > 2 Then
+		If mode = DBMode.Open AndAlso _workSpaceVersion > KNOWNWORKSPACEVERSION Then
 			Throw New WorkspaceDBVersionException()
 		End If
 	End Sub
