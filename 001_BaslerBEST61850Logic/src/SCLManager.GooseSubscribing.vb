@@ -1,6 +1,4 @@
 Imports Basler.BEST61850.Interface
-Imports bb = Basler.BEST61850.Logic.My.Resources
-Imports bx = Basler.BEST61850.Logic
 
 Partial Public Class SCLManager
 
@@ -74,7 +72,7 @@ Partial Public Class SCLManager
     ''' <param name="type"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetLowestLevelDONamesForLogicalNode(ByVal cidName As String, ByVal scdName As String, ByVal lDeviceInst As String, ByVal logicalNode As bx.LogicalNodeData, ByVal type As IEDType) As List(Of String)
+    Public Function GetLowestLevelDONamesForLogicalNode(ByVal cidName As String, ByVal scdName As String, ByVal lDeviceInst As String, ByVal logicalNode As LogicalNodeData, ByVal type As IEDType) As List(Of String)
 
         Dim cid As tCID = Me.GetCID(cidName, scdName, type, SCLManager.TemplateType.User, True)
 
@@ -260,7 +258,7 @@ Partial Public Class SCLManager
     ''' <param name="onlyReturnBooleanTypes">True means boolean lowest level DA strings should be returned; false means boolean lowest level DA strings should NOT be returned</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetLowestLevelDANamesForDO(ByVal cidName As String, ByVal scdName As String, ByVal lDeviceInst As String, ByVal logicalNode As bx.LogicalNodeData,
+    Public Function GetLowestLevelDANamesForDO(ByVal cidName As String, ByVal scdName As String, ByVal lDeviceInst As String, ByVal logicalNode As LogicalNodeData,
                                                ByVal doName As String, ByVal type As IEDType, ByVal onlyReturnBooleanTypes As Boolean) As List(Of String)
 
         Dim cid As tCID = Me.GetCID(cidName, scdName, type, SCLManager.TemplateType.User, True)
@@ -746,7 +744,7 @@ Partial Public Class SCLManager
     ''' <param name="type"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetFCForDA(ByVal cidName As String, ByVal scdName As String, ByVal logicalNode As bx.LogicalNodeData, ByVal doName As String, ByVal daName As String, ByVal type As IEDType) As tFCEnum
+    Public Function GetFCForDA(ByVal cidName As String, ByVal scdName As String, ByVal logicalNode As LogicalNodeData, ByVal doName As String, ByVal daName As String, ByVal type As IEDType) As tFCEnum
 
         Dim cid As tCID = Me.GetCID(cidName, scdName, type, SCLManager.TemplateType.User, True)
 
