@@ -81,7 +81,7 @@ Friend Class AppCommunications
 
 
     Public Sub New()
-        MyBase.New(4000)
+        MyBase.New(ProgramData.MAX_TX_LIMIT)
     End Sub
 
 

@@ -176,8 +176,8 @@ Friend Class CommServiceManager
             Dim writeSaveArgs As New BaseBEProtocol.RequestSaveArgs(False, False, False, False)
             success = _comm.Protocol.RequestEditKey(args, writeSaveArgs, False, True, Nothing)
             HandleLoginErrorCodes(args, result, owner)
-            Dim logoutSuccess As Boolean = RequestPortAccess("*EMPTY*", True)
-            success = success And logoutSuccess
+            Dim portAccessSuccess As Boolean = RequestPortAccess("*EMPTY*", True)
+            success = success And portAccessSuccess
 
         Catch ex As Exception
             log.Error(ex)
@@ -376,7 +376,7 @@ Friend Class CommServiceManager
         _comm = New AppCommunications()
     End Sub
 
-    Friend Function ReadDataFromDevice(ByVal keys As List(Of String), ByVal requestDesc As String, Optional ByVal keyTypes As List(Of DeviceDataType) = Nothing, Optional ByVal waitTimeMs As Integer = 5000) As SendDataEventArgs.DeviceData()
+    Friend Function ReadDataFromDevice(ByVal keys As List(Of String), ByVal requestDesc As String, Optional ByVal keyTypes As List(Of DeviceDataType) = Nothing, Optional ByVal waitTimeMs As Integer = ProgramData.READ_TIMEOUT_MS) As SendDataEventArgs.DeviceData()
         Try
             Dim types As New ArrayList
             Dim values As New ArrayList

@@ -134,7 +134,7 @@ Partial Public Class MainForm
     ' Handlers for when a docking panel is docked or floated:
     Private Sub PanelChangedState(ByVal sender As Object, ByVal e As VisibilityChangedEventArgs) Handles uiDockManager.VisibilityChanged
         Dim state As DockVisibility = e.Visibility
-        Dim name As String = CType(e, DockPanelEventArgs).Panel.Name
+        Dim name As String = e.Panel.Name
 
         ' Same guard as the View menu handler, for events raised before _controller exists.
         If _controller IsNot Nothing Then
@@ -265,12 +265,12 @@ Partial Public Class MainForm
             Dim data As String = e.Data.GetData(DataFormats.Text).ToString
 
             ' Retrieve the source client  
-            Dim workspaceTreeList As TreeList = CType(sender, TreeList)
-            Dim targetPoint As Point = workspaceTreeList.PointToClient(New Point(e.X, e.Y))
-            Dim hitInfo As TreeListHitInfo = workspaceTreeList.CalcHitInfo(targetPoint)
+            Dim templatesTreeList As TreeList = CType(sender, TreeList)
+            Dim targetPoint As Point = templatesTreeList.PointToClient(New Point(e.X, e.Y))
+            Dim hitInfo As TreeListHitInfo = templatesTreeList.CalcHitInfo(targetPoint)
 
             ' Get the node under the mouse cursor and check its depth level  
-            Dim node As TreeListNode = workspaceTreeList.GetNodeByVisibleIndex(workspaceTreeList.TopVisibleNodeIndex + hitInfo.MousePoint.Y \ workspaceTreeList.ViewInfo.RowHeight)
+            Dim node As TreeListNode = templatesTreeList.GetNodeByVisibleIndex(templatesTreeList.TopVisibleNodeIndex + hitInfo.MousePoint.Y \ templatesTreeList.ViewInfo.RowHeight)
             Dim canDrop As Boolean
 
             ' Basler templates are refused before the position is checked, so they can never

@@ -192,16 +192,16 @@ Partial Public Class MainFormController
         For Each possibleRange As String In possibleRanges
             ' The plus form is tested first, so an entry is read as a range only when it has no
             ' plus sign.
-            If possibleRange.IndexOf("+"c) > -1 Then
+            If possibleRange.IndexOf(GREATER_THAN_SYMBOL) > -1 Then
                 ' 100+
-                Dim start As Integer = CType(possibleRange.TrimEnd("+"c), Integer)
+                Dim start As Integer = CType(possibleRange.TrimEnd(GREATER_THAN_SYMBOL), Integer)
 
                 If ccValue >= start Then
                     isIncluded = True
                 End If
-            ElseIf possibleRange.IndexOf("-"c) > -1 Then
+            ElseIf possibleRange.IndexOf(RANGE_SYMBOL) > -1 Then
                 ' 99-125
-                Dim fromTo As String() = possibleRange.Split("-"c)
+                Dim fromTo As String() = possibleRange.Split(RANGE_SYMBOL)
                 Dim start As Integer = CType(fromTo(0), Integer)
                 Dim [end] As Integer = CType(fromTo(1), Integer)
 
@@ -501,7 +501,7 @@ Partial Public Class MainFormController
 
         Dim publishGooseInfo As New DataTable
 
-        For Each columnName As PublishedGooseColumnNames In DirectCast([Enum].GetValues(GetType(PublishedGooseColumnNames)), Array)
+        For Each columnName As PublishedGooseColumnNames In [Enum].GetValues(GetType(PublishedGooseColumnNames))
             publishGooseInfo.Columns.Add(columnName.ToString)
         Next
 
@@ -561,7 +561,7 @@ Partial Public Class MainFormController
 
         Dim borderText As String = "Dataset"
 
-        For Each columnName As PublishedGooseDetailColumnNames In DirectCast([Enum].GetValues(GetType(PublishedGooseDetailColumnNames)), Array)
+        For Each columnName As PublishedGooseDetailColumnNames In [Enum].GetValues(GetType(PublishedGooseDetailColumnNames))
             detailsInfo.Columns.Add(columnName.ToString)
         Next
 
@@ -611,12 +611,12 @@ Partial Public Class MainFormController
 
     Private Sub PopulateSubscribedGooseTab(ied As EasyIED, iedType As SCLManager.IEDType, templateType As SCLManager.TemplateType, iedIsEditable As Boolean)
         Dim subscribeGooseSourceInfo As New DataTable
-        For Each columnName As SubscribedGooseSourceColumnNames In DirectCast([Enum].GetValues(GetType(SubscribedGooseSourceColumnNames)), Array)
+        For Each columnName As SubscribedGooseSourceColumnNames In [Enum].GetValues(GetType(SubscribedGooseSourceColumnNames))
             subscribeGooseSourceInfo.Columns.Add(columnName.ToString)
         Next
 
         Dim subscribeGooseDestinationInfo As New DataTable
-        For Each columnName As SubscribedGooseDestinationColumnNames In DirectCast([Enum].GetValues(GetType(SubscribedGooseDestinationColumnNames)), Array)
+        For Each columnName As SubscribedGooseDestinationColumnNames In [Enum].GetValues(GetType(SubscribedGooseDestinationColumnNames))
             subscribeGooseDestinationInfo.Columns.Add(columnName.ToString)
         Next
 

@@ -232,15 +232,15 @@ Partial Public Class MainFormController
     ''' </summary>
     ''' <remarks></remarks>
     Private Function CheckDeviceCC(deviceName As String) As Boolean
-        Dim scdNamevariable As String
-        Dim cidNamevariable As String
+        Dim minimumCC As String
+        Dim supportedCCField As String
 
         If deviceName = "BE1-11" Then
-            cidNamevariable = "8+"
-            scdNamevariable = "8"
+            supportedCCField = ProgramData.BE1_11_DEFAULT_CC_VERSION
+            minimumCC = ProgramData.BE1_11_MINIMUM_CC_VERSION
         Else
-            cidNamevariable = "9999"
-            scdNamevariable = "9999"
+            supportedCCField = "9999"
+            minimumCC = "9999"
         End If
 
         Dim getKeys As List(Of String) = New List(Of String)()
@@ -248,7 +248,7 @@ Partial Public Class MainFormController
 
 
         Dim readResults As Basler.BESTCOMS.Communications.SendDataEventArgs.DeviceData() =
-             _commManager.ReadDataFromDevice(getKeys, "Device Version", Nothing, 5000)
+             _commManager.ReadDataFromDevice(getKeys, "Device Version", Nothing, ProgramData.READ_TIMEOUT_MS)
         If readResults IsNot Nothing AndAlso readResults.Length > 0 AndAlso
             VersionUtils.IsValidVersion(readResults(0).Value, True) Then
             'This checks device cc against the software cc
@@ -259,14 +259,14 @@ Partial Public Class MainFormController
             _connectedDeviceCC = CInt(VersionUtils.ParseCCFromVersion(version))
             ' The CC field string is matched against the device CC. On a mismatch, the floor below
             ' decides which side must be updated.
-            If CCIsIncludedInCCField(cidNamevariable, _connectedDeviceCC) Then
+            If CCIsIncludedInCCField(supportedCCField, _connectedDeviceCC) Then
                 Return True
             Else
                 AddDevMessage(String.Format("Version Error: {0} version {1}, program cc version {2}",
-                                    deviceName, version, cidNamevariable))
+                                    deviceName, version, supportedCCField))
                 ' A device CC below the floor means the device needs newer software. Otherwise
                 ' this tool needs a newer version.
-                If CInt(VersionUtils.ParseCCFromVersion(version)) < CInt(scdNamevariable) Then
+                If CInt(VersionUtils.ParseCCFromVersion(version)) < CInt(minimumCC) Then
                     HandleError(String.Format("The device needs a new version software.{0}" &
                                               "In order to communicate to this device you need to get the new version.",
                                               vbCrLf), Nothing)
@@ -307,7 +307,7 @@ Partial Public Class MainFormController
         getKeys.Add(_sclManager.GetDeviceKey("Style Number", deviceName))
 
         Dim readResults As Basler.BESTCOMS.Communications.SendDataEventArgs.DeviceData() =
-            _commManager.ReadDataFromDevice(getKeys, "Style Number", Nothing, 5000)
+            _commManager.ReadDataFromDevice(getKeys, "Style Number", Nothing, ProgramData.READ_TIMEOUT_MS)
         If readResults IsNot Nothing Then
             Dim style_Number As String = readResults(0).Value
             HandleMessages(String.Format("{0} Style Number:{1}", deviceName, style_Number))
@@ -573,7 +573,7 @@ Restart:
             getKeys.Add(_sclManager.GetDeviceKey("Style Number", cidName, scdName))
             Dim style_Number As String
             Dim readResults As Basler.BESTCOMS.Communications.SendDataEventArgs.DeviceData() =
-            _commManager.ReadDataFromDevice(getKeys, "Download Style From Device", Nothing, 5000)
+            _commManager.ReadDataFromDevice(getKeys, "Download Style From Device", Nothing, ProgramData.READ_TIMEOUT_MS)
             style_Number = ""
             If Not readResults Is Nothing Then
                 ' if true we got the styleNumber
@@ -641,7 +641,7 @@ Restart:
 
                                     ' get style number (A2)
                                     getKeysStyleNumber.Add(_sclManager.GetDeviceKey("Style Number", curBest61850Data.BEST61850Data.deviceName))
-                                    Dim readResults As Basler.BESTCOMS.Communications.SendDataEventArgs.DeviceData() = _commManager.ReadDataFromDevice(getKeysStyleNumber, "Style Number", Nothing, 5000)
+                                    Dim readResults As Basler.BESTCOMS.Communications.SendDataEventArgs.DeviceData() = _commManager.ReadDataFromDevice(getKeysStyleNumber, "Style Number", Nothing, ProgramData.READ_TIMEOUT_MS)
 
                                     If Not readResults Is Nothing Then
                                         ' For this device at template version 2, the version the

@@ -366,12 +366,12 @@ Partial Public Class MainFormController
 #Region "Mouse Down/Move"
   Public Sub TemplatesMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
     If e.Button = MouseButtons.Left Then
-      Dim info As TreeListHitInfo = DirectCast(_mainForm.uiTemplatesTreeList.CalcHitInfo(New Point(e.X, e.Y)), TreeListHitInfo)
+      Dim info As TreeListHitInfo = _mainForm.uiTemplatesTreeList.CalcHitInfo(New Point(e.X, e.Y))
 
       ' Level > 0 keeps top-level group nodes from being dragged.
       If (info.HitInfoType = HitInfoType.Cell Or info.HitInfoType = HitInfoType.Column) AndAlso info.Node.Level > 0 Then
         info.Node.Selected = True
-        _currentDraggingNode = DirectCast(info.Node, TreeListNode)
+        _currentDraggingNode = info.Node
       Else
         _currentDraggingNode = Nothing
       End If
@@ -395,11 +395,11 @@ Partial Public Class MainFormController
 
   Public Sub WorkspaceMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
     If e.Button = MouseButtons.Left Then
-      Dim info As TreeListHitInfo = DirectCast(_mainForm.uiWorkSpaceTreeList.CalcHitInfo(New Point(e.X, e.Y)), TreeListHitInfo)
+      Dim info As TreeListHitInfo = _mainForm.uiWorkSpaceTreeList.CalcHitInfo(New Point(e.X, e.Y))
 
       If (info.HitInfoType = HitInfoType.Cell Or info.HitInfoType = HitInfoType.Column) AndAlso info.Node.Level > 0 Then
         info.Node.Selected = True
-        _currentDraggingNode = DirectCast(info.Node, TreeListNode)
+        _currentDraggingNode = info.Node
       Else
         _currentDraggingNode = Nothing
       End If

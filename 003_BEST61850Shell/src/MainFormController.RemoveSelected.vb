@@ -47,23 +47,23 @@ Partial Public Class MainFormController
         ' These two lists run in parallel: the key at each index is read or written with the type
         ' at the same index. The read results are taken by position further down (0 IP, 1 subnet,
         ' 2 gateway, 3 DHCP), so this order has to stay as it is.
-        Dim paramueterValues As New List(Of String)
+        Dim parameterKeys As New List(Of String)
         Dim paramueterTypes As New List(Of Basler.Utilities.DeviceDataType)
         Dim differences As New StringBuilder
         Dim updatedValues As New List(Of String)
-        Dim continueWithDownload = True
+        Dim continueWithUpload = True
 
         ' Add the network setting parameters to check.
-        paramueterValues.Add(_sclManager.GetDeviceKey("Ip Address", cidName, scdName))
-        paramueterValues.Add(_sclManager.GetDeviceKey("Subnet", cidName, scdName))
-        paramueterValues.Add(_sclManager.GetDeviceKey("Gateway", cidName, scdName))
-        paramueterValues.Add(_sclManager.GetDeviceKey("Use DHCP", cidName, scdName))
+        parameterKeys.Add(_sclManager.GetDeviceKey("Ip Address", cidName, scdName))
+        parameterKeys.Add(_sclManager.GetDeviceKey("Subnet", cidName, scdName))
+        parameterKeys.Add(_sclManager.GetDeviceKey("Gateway", cidName, scdName))
+        parameterKeys.Add(_sclManager.GetDeviceKey("Use DHCP", cidName, scdName))
         paramueterTypes.Add(DeviceDataType.IpAddress)
         paramueterTypes.Add(DeviceDataType.IpAddress)
         paramueterTypes.Add(DeviceDataType.IpAddress)
         paramueterTypes.Add(DeviceDataType.UNSIGNED8)
 
-        Dim networkSettings = _commManager.ReadDataFromDevice(paramueterValues, "Download Network Settings", paramueterTypes)
+        Dim networkSettings = _commManager.ReadDataFromDevice(parameterKeys, "Download Network Settings", paramueterTypes)
         ' A failed read returns Nothing. In that case the comparison is skipped and the upload is
         ' stopped.
         If networkSettings IsNot Nothing Then
@@ -82,14 +82,14 @@ Partial Public Class MainFormController
 
             ' Compare current device settings with new CID network settings.
             ' Build the list of parameter values being set if they do not match.
-            paramueterValues.Clear()
+            parameterKeys.Clear()
             paramueterTypes.Clear()
             ' The lists are cleared and reused for the write. Only settings that differ are added,
             ' each with its key, type and value at the same index. The write order (IP, gateway,
             ' subnet, DHCP) does not need to match the read order.
             If currentIpAddress <> newDeviceSettings.IEDProperties.IPAddress Then
                 differences.AppendLine("IP Address")
-                paramueterValues.Add(_sclManager.GetDeviceKey("Ip Address", cidName, scdName))
+                parameterKeys.Add(_sclManager.GetDeviceKey("Ip Address", cidName, scdName))
                 paramueterTypes.Add(DeviceDataType.IpAddress)
                 Dim formattedVal As String = ""
                 successfullySet = successfullySet And FormatIPtoDeviceAddress(newDeviceSettings.IEDProperties.IPAddress, formattedVal)
@@ -97,7 +97,7 @@ Partial Public Class MainFormController
             End If
             If currentGateway <> newDeviceSettings.IEDProperties.Gateway Then
                 differences.AppendLine("Gateway Address")
-                paramueterValues.Add(_sclManager.GetDeviceKey("Gateway", cidName, scdName))
+                parameterKeys.Add(_sclManager.GetDeviceKey("Gateway", cidName, scdName))
                 paramueterTypes.Add(DeviceDataType.IpAddress)
                 Dim formattedVal As String = ""
                 successfullySet = successfullySet And FormatIPtoDeviceAddress(newDeviceSettings.IEDProperties.Gateway, formattedVal)
@@ -105,7 +105,7 @@ Partial Public Class MainFormController
             End If
             If currentSubnet <> newDeviceSettings.IEDProperties.Subnet Then
                 differences.AppendLine("Subnet Address")
-                paramueterValues.Add(_sclManager.GetDeviceKey("Subnet", cidName, scdName))
+                parameterKeys.Add(_sclManager.GetDeviceKey("Subnet", cidName, scdName))
                 paramueterTypes.Add(DeviceDataType.IpAddress)
                 Dim formattedVal As String = ""
                 successfullySet = successfullySet And FormatIPtoDeviceAddress(newDeviceSettings.IEDProperties.Subnet, formattedVal)
@@ -115,7 +115,7 @@ Partial Public Class MainFormController
             ' static addresses from the CID take effect.
             If currentUseDHCP Then
                 differences.AppendLine("Use DHCP")
-                paramueterValues.Add(_sclManager.GetDeviceKey("Use DHCP", cidName, scdName))
+                parameterKeys.Add(_sclManager.GetDeviceKey("Use DHCP", cidName, scdName))
                 paramueterTypes.Add(DeviceDataType.IpAddress)
                 updatedValues.Add("0")
             End If
@@ -123,7 +123,7 @@ Partial Public Class MainFormController
 
             ' If there is a difference between the device network settings and the CID network settings, then
             ' allow the user to change the device network settings to the CID network settings.
-            If paramueterValues.Count > 0 Then
+            If parameterKeys.Count > 0 Then
                 Dim message As String
                 If successfullySet Then
                     message = String.Format("There are differences between the network settings in the device " _
@@ -135,17 +135,17 @@ Partial Public Class MainFormController
                                                     MessageBoxIcon.Information)
                     ' Only Yes changes the device, and only after administrator access has been
                     ' confirmed. If access is not granted, or the write fails, the upload still
-                    ' goes ahead with continueWithDownload left True. No leaves the device
+                    ' goes ahead with continueWithUpload left True. No leaves the device
                     ' unchanged and goes on with the upload. Only Cancel stops it.
                     If response = DialogResult.Yes Then
                         Dim deviceRules = DeviceRulesFactory.GetDeviceRules(_connectDeviceName)
                         If _commManager.CheckAccessLevel(ISecurity.AccessLevels.AdministratorAccess, deviceRules.EnforceAllCaps(_connectedDeviceCC)) Then
-                            If Not _commManager.SendDataToDevice(paramueterValues, updatedValues, "Update Network Settings", paramueterTypes) Then
+                            If Not _commManager.SendDataToDevice(parameterKeys, updatedValues, "Update Network Settings", paramueterTypes) Then
                                 HandleError("Failed to set device network settings.")
                             End If
                         End If
                     ElseIf response = DialogResult.Cancel Then
-                        continueWithDownload = False
+                        continueWithUpload = False
                     End If
                 Else
                     ' Format error
@@ -158,16 +158,16 @@ Partial Public Class MainFormController
                     Dim response = CustomMessageBoxController.ShowMessage(_mainForm, message, "", "Network Setting Problems",
                                                                           MessageBoxButtons.YesNo, MessageBoxIcon.Information)
                     If response = DialogResult.No Then
-                        continueWithDownload = False
+                        continueWithUpload = False
                     End If
                 End If
             End If
         Else
             AddToLog("Unable to check network settings.", Drawing.Color.Red)
-            continueWithDownload = False
+            continueWithUpload = False
         End If
 
-        Return continueWithDownload
+        Return continueWithUpload
 
     End Function
 

@@ -50,7 +50,7 @@ Partial Public Class MainFormController
         Try
             _mainForm = form
             _sclManager = New SCLManager(App.Instance)
-            _commManager = New CommServiceManager(4000, False)
+            _commManager = New CommServiceManager(ProgramData.MAX_TX_LIMIT, False)
         Catch ex As Exception
             ' Construction failures are reported rather than thrown, so the controller can
             ' exist with _sclManager or _commManager still Nothing.
