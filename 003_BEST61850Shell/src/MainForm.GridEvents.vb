@@ -43,16 +43,16 @@ Partial Public Class MainForm
         Handles gvLNwithDeadbands.FocusedRowChanged
         With gvLNwithDeadbands
             If gvLNwithDeadbands.GetFocusedDataRow() IsNot Nothing Then
-                ' The key is built as IED.LD.LN.DO.DA, taken from columns 4, 1, 0, 2 and 3 in that
-                ' order. For example, "IED1.LD0.MMXU1.TotW.db". This format must match the one in
+                ' The key is built as ldInst.lnType.lnClass.inst.prefix, taken from columns 4, 1, 0, 2
+                ' and 3 in that order. For example, "LD0.T1.MMXU.1.". This format must match the one in
                 ' ShowDeadbandeditor, or details and editor will look up different entries.
-                Dim IEDName As String = .GetFocusedDataRow()(4).ToString()
-                Dim ldInstName As String = .GetFocusedDataRow()(1).ToString()
-                Dim lnName As String = .GetFocusedDataRow()(0).ToString()
-                Dim doName As String = .GetFocusedDataRow()(2).ToString()
-                Dim daName As String = .GetFocusedDataRow()(3).ToString()
+                Dim ldInst As String = .GetFocusedDataRow()(4).ToString()
+                Dim lnType As String = .GetFocusedDataRow()(1).ToString()
+                Dim lnClass As String = .GetFocusedDataRow()(0).ToString()
+                Dim inst As String = .GetFocusedDataRow()(2).ToString()
+                Dim prefix As String = .GetFocusedDataRow()(3).ToString()
                 Dim deadbandKey As String _
-                    = String.Format("{0}.{1}.{2}.{3}.{4}", IEDName, ldInstName, lnName, doName, daName)
+                    = String.Format("{0}.{1}.{2}.{3}.{4}", ldInst, lnType, lnClass, inst, prefix)
                 _controller.PopulateDeadbandDetails(deadbandKey)
             End If
         End With
@@ -293,15 +293,15 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub ShowDeadbandeditor()
         With gvLNwithDeadbands
-            Dim IEDName As String = .GetFocusedDataRow()(4).ToString()
-            Dim ldInstName As String = .GetFocusedDataRow()(1).ToString()
-            Dim lnName As String = .GetFocusedDataRow()(0).ToString()
-            Dim doName As String = .GetFocusedDataRow()(2).ToString()
-            Dim daName As String = .GetFocusedDataRow()(3).ToString()
-            ' This must use the same IED.LD.LN.DO.DA format and column order as
+            Dim ldInst As String = .GetFocusedDataRow()(4).ToString()
+            Dim lnType As String = .GetFocusedDataRow()(1).ToString()
+            Dim lnClass As String = .GetFocusedDataRow()(0).ToString()
+            Dim inst As String = .GetFocusedDataRow()(2).ToString()
+            Dim prefix As String = .GetFocusedDataRow()(3).ToString()
+            ' This must use the same ldInst.lnType.lnClass.inst.prefix format and column order as
             ' gvLNwithDeadbands_FocusedRowChanged.
             Dim deadbandKey As String _
-                = String.Format("{0}.{1}.{2}.{3}.{4}", IEDName, ldInstName, lnName, doName, daName)
+                = String.Format("{0}.{1}.{2}.{3}.{4}", ldInst, lnType, lnClass, inst, prefix)
             _controller.OpenFormForDeadbands(deadbandKey)
         End With
     End Sub
