@@ -305,7 +305,7 @@ Public Class Comm
                 End If
 
             Catch ex As ConnectionException
-                Dim e2 As New ErrorEventArgs() With {.StatusCode = 50}
+                Dim e2 As New ErrorEventArgs() With {.StatusCode = IConnection.ErrorStatusCode.ConnectionError}
                 '  Specific cases for ConnectionException ;that ended in a Connection Failure
                 _isOpen = False
                 Select Case ex.ExeceptionReason
@@ -322,7 +322,7 @@ Public Class Comm
                 Dim errorDescription = vbCrLf & ex.Message & vbCrLf & ex.StackTrace
                 _isOpen = False
                 e2.Description = String.Format(ml_string(124, "Error connecting to Basler Device: {0}."), errorDescription)
-                e2.StatusCode = 50
+                e2.StatusCode = IConnection.ErrorStatusCode.ConnectionError
                 log.Fatal(e2.Description, ex)
                 _metrics.ERRinfo = e2.Description
                 RaiseEvent OnError(e2)
@@ -341,15 +341,15 @@ Public Class Comm
     ''' <remarks></remarks>
     Private Sub GoSecure(ByRef acceptConnection As Boolean, ByVal ipaddr As String)
         If conn IsNot Nothing And conn.IsConnected Then
-            Dim m_Cert As System.Security.Cryptography.X509Certificates.X509Certificate = Nothing
+            Dim cert As System.Security.Cryptography.X509Certificates.X509Certificate = Nothing
             Try
-                Dim state As SecurityState = conn.GoSecure(ipaddr, True, m_Cert)
+                Dim state As SecurityState = conn.GoSecure(ipaddr, True, cert)
                 If state <> SecurityState.Secure Then
-                    If m_Cert Is Nothing Then
+                    If cert Is Nothing Then
                         Windows.Forms.MessageBox.Show("Secure Connection Failed")
                         Return
                     End If
-                    Dim bCert As Org.BouncyCastle.X509.X509Certificate = Org.BouncyCastle.Security.DotNetUtilities.FromX509Certificate(m_Cert)
+                    Dim bCert As Org.BouncyCastle.X509.X509Certificate = Org.BouncyCastle.Security.DotNetUtilities.FromX509Certificate(cert)
                     Dim sig As String = BitConverter.ToString(bCert.GetSignature())
                     Dim fingerprints As Specialized.StringCollection = New Specialized.StringCollection
                     Dim certData As CertificateDetails2 = New CertificateDetails2
@@ -358,7 +358,7 @@ Public Class Comm
                         fingerprints = certData.CertFingerPrints
                         For Each fp As String In fingerprints
                             Dim entry As String() = fp.Split(";"c)
-                            If entry.Length = 3 AndAlso entry(0).Equals(ipaddr) AndAlso entry(1).Equals(m_Cert.GetCertHashString) AndAlso entry(2).Equals(sig) Then
+                            If entry.Length = 3 AndAlso entry(0).Equals(ipaddr) AndAlso entry(1).Equals(cert.GetCertHashString) AndAlso entry(2).Equals(sig) Then
                                 ' Trusted Certificate
                                 Return
                             End If
@@ -404,7 +404,7 @@ Public Class Comm
                     Dim startRange As Integer = scm.uiCertificateInfo.Text.Length
                     scm.uiCertificateInfo.AppendText(String.Format("Certificate Information:{0}", Environment.NewLine))
                     scm.uiCertificateInfo.AppendText(Environment.NewLine)
-                    scm.uiCertificateInfo.AppendText(m_Cert.ToString())
+                    scm.uiCertificateInfo.AppendText(cert.ToString())
                     Dim extensions As Org.BouncyCastle.Asn1.X509.X509Extensions = bCert.CertificateStructure.TbsCertificate.Extensions
                     If extensions IsNot Nothing Then
                         Dim e As IEnumerator = extensions.ExtensionOids.GetEnumerator()
@@ -479,7 +479,7 @@ Public Class Comm
                         Case SecureConnectionMessage.ButtonSelect.Temporarily
                             acceptConnection = True
                         Case SecureConnectionMessage.ButtonSelect.Permanently
-                            fingerprints.Add(String.Format("{0};{1};{2}", ipaddr, m_Cert.GetCertHashString(), sig))
+                            fingerprints.Add(String.Format("{0};{1};{2}", ipaddr, cert.GetCertHashString(), sig))
                             ' This will need to change for the IPDLX case.  This also needs to be saved in a device configurable class.
                             certData.CertFingerPrints = fingerprints
                             certData.Save()
@@ -494,9 +494,9 @@ Public Class Comm
                 acceptConnection = False
                 Disconnect()
             Finally
-                If m_Cert IsNot Nothing Then
-                    m_Cert.Reset()
-                    m_Cert = Nothing
+                If cert IsNot Nothing Then
+                    cert.Reset()
+                    cert = Nothing
                 End If
             End Try
         End If
@@ -584,7 +584,7 @@ Public Class Comm
                 Dim e As New ErrorEventArgs()
                 Dim errorDescription = vbCrLf & ex.Message & vbCrLf & ex.StackTrace
                 e.Description = String.Format(ml_string(128, "Error disconnecting from Basler Device: {0}."), errorDescription)
-                e.StatusCode = 51
+                e.StatusCode = IConnection.ErrorStatusCode.DisconnectionError
                 log.Fatal(e.Description, ex)
                 _metrics.ERRinfo = e.Description
                 RaiseEvent OnError(e)
@@ -731,7 +731,7 @@ Public Class Comm
                                 If .KVPairs(i).DataIsByteArray = True Then
                                     valuesToWrite(i) = .KVPairs(i).Buffer
                                 Else
-                                    If .KVPairs(i).Type = 5 OrElse .KVPairs(i).Type = 4 Then ' The 4 and 5 number here correspond to the single and double FP numbers
+                                    If .KVPairs(i).Type = DeviceDataType.Double OrElse .KVPairs(i).Type = DeviceDataType.Float Then
                                         .KVPairs(i).Value = FormatUtils.SetDecimalSeparator(.KVPairs(i).Value)
                                     End If
                                     valuesToWrite(i) = ConvertBP.ConvertValue(.KVPairs(i).Value, GetBinaryProtocolDatatype(.KVPairs(i).Type))
@@ -1012,16 +1012,16 @@ Public Class Comm
 
         log.Info("ConnectUSB - USBDeviceName=" & _deviceParams.USBDeviceName)
 
-        Using dev As New WaitView()
+        Using waitView As New WaitView()
             If Not (String.IsNullOrWhiteSpace(_deviceParams.Model)) AndAlso Not (String.IsNullOrWhiteSpace(_deviceParams.SerialNumber)) Then
-                dev.Initialize("*EMPTY*", ml_string(132, "Connecting to ") & _deviceParams.Model, "*EMPTY*", False, 100, 1, True, Nothing, Nothing, False)
-                dev.ShowView()
+                waitView.Initialize("*EMPTY*", ml_string(132, "Connecting to ") & _deviceParams.Model, "*EMPTY*", False, 100, 1, True, Nothing, Nothing, False)
+                waitView.ShowView()
                 StartUSBConnectionTask(ConnectionTask, _deviceParams.Model, _deviceParams.SerialNumber)
                 Return
             End If
 
-            dev.Initialize("*EMPTY*", ml_string(133, "Detecting connected USB devices"), "*EMPTY*", False, 100, 1, True, Nothing, Nothing, False)
-            dev.ShowView()
+            waitView.Initialize("*EMPTY*", ml_string(133, "Detecting connected USB devices"), "*EMPTY*", False, 100, 1, True, Nothing, Nothing, False)
+            waitView.ShowView()
             Using USBDeviceList As New ConnectedUSB() With {.ShowAddButtons = False}
                 Dim connectedDevices() As UsbDeviceIndentifier = ExtendedBinaryProtocolConnection.GetConnectedUsb()
                 If connectedDevices Is Nothing Then
@@ -1063,14 +1063,14 @@ Public Class Comm
                     _deviceParams.SerialNumber = selSerial
 
                     If Not String.IsNullOrEmpty(selDevice) AndAlso selDevice <> "USBUserCancel" Then
-                        dev.Initialize("*EMPTY*", ml_string(137, "Connecting to device: ") & USBDeviceList.USBModelName, "*EMPTY*", False, 100, 1, True, Nothing, Nothing, False)
+                        waitView.Initialize("*EMPTY*", ml_string(137, "Connecting to device: ") & USBDeviceList.USBModelName, "*EMPTY*", False, 100, 1, True, Nothing, Nothing, False)
                         Thread.Sleep(500)
                         StartUSBConnectionTask(ConnectionTask, _deviceParams.Model, _deviceParams.SerialNumber)
                     End If
                 End If
                 connectedDevices = Nothing
                 USBDeviceList.Close()
-                dev.Close()
+                waitView.Close()
             End Using
         End Using
     End Sub
@@ -1130,9 +1130,9 @@ Public Class Comm
     ''' <param name="ConnectionTask"></param>
     ''' <remarks></remarks>
     Private Sub ConnectEthernet(ByRef ConnectionTask As Task)
-        Using dev = New WaitView()
-            dev.Initialize("*EMPTY*", ml_string(138, "Connecting over Ethernet"), "*EMPTY*", False, 100, 1, True, Nothing, Nothing, False)
-            dev.ShowView()
+        Using waitView = New WaitView()
+            waitView.Initialize("*EMPTY*", ml_string(138, "Connecting over Ethernet"), "*EMPTY*", False, 100, 1, True, Nothing, Nothing, False)
+            waitView.ShowView()
 
             ' Disconnect first as there is a bug in the BinaryProtocol layer
             conn.Disconnect()
@@ -1142,7 +1142,7 @@ Public Class Comm
                 conn.Connect(IPAddress.Parse(_deviceParams.GatewayIPAddress), _deviceParams.GatewayIPPort, Nothing, False)
                 GoSecure(ContinueConnection, _deviceParams.GatewayIPAddress)
                 If ContinueConnection Then
-                    If SecureLogin(dev) Then
+                    If SecureLogin(waitView) Then
                         ForwardConnection(_deviceParams.IPAddress, _deviceParams.IPPort)
                     Else
                         conn.Disconnect()
@@ -1156,7 +1156,7 @@ Public Class Comm
                 conn.Connect(IPAddress.Parse(_deviceParams.IPAddress), _deviceParams.IPPort, Nothing, False)
             End If
             _modelname = conn.ModelName()
-            dev.Close()
+            waitView.Close()
         End Using
     End Sub
 

@@ -176,17 +176,17 @@ Public Class SerialPortSettings
   Public Enum BaudRates As Integer
     AutoDetect = -2
     [All] = -1
-    None = CInt(0)
-    _1200 = CInt(1200)
-    _2400 = CInt(2400)
-    _4800 = CInt(4800)
-    _9600 = CInt(9600)
-    _14400 = CInt(14400)
-    _19200 = CInt(19200)
-    _28800 = CInt(28800)
-    _38400 = CInt(38400)
-    _57600 = CInt(57600)
-    _115200 = CInt(115200)
+    None = 0
+    _1200 = 1200
+    _2400 = 2400
+    _4800 = 4800
+    _9600 = 9600
+    _14400 = 14400
+    _19200 = 19200
+    _28800 = 28800
+    _38400 = 38400
+    _57600 = 57600
+    _115200 = 115200
   End Enum
   ''' <summary>
   ''' Each value equals the data bit count, so CInt(_8) is 8.

@@ -126,7 +126,7 @@ Public Class ConnectedUSB
     ''' With no selection nothing is set and the dialog stays open, since this button carries no
     ''' DialogResult of its own.
     ''' </summary>
-    Private Sub uiOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uiConnect.Click
+    Private Sub uiConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uiConnect.Click
         If uiUSBDevices.SelectedItems.Count > 0 Then
             USBModelName = uiUSBDevices.SelectedItems(0).SubItems(0).Text
             USBDeviceSerialNumber = uiUSBDevices.SelectedItems(0).SubItems(1).Text

@@ -1,5 +1,5 @@
 // Stands in for DeviceDataType of the maker's Basler.Utilities library: the type of a device setting's
-// value. Float is 4 and Double 5 (Comm.vb tests those two numbers for floating point values).
+// value. Float is 4 and Double 5 (Comm.vb tests those two for floating point values).
 // IpAddress is UInt32: the program keeps an address as the decimal text of a 32-bit number
 // (FormatIPtoDeviceAddress), and UNSIGNED8 is Uint8.
 namespace Basler.Utilities
