@@ -301,35 +301,35 @@ namespace USBIOCOMInterOp
         /// </summary>
         public void ReadComplete(object a) {
             if (m_ReadCompleteDelegate != null) {
-                m_ReadCompleteDelegate((object)a);
+                m_ReadCompleteDelegate(a);
                 return;
             }
         }
 
         public void WriteComplete(object a) {
             if (m_WriteCompleteDelegate != null) {
-                m_WriteCompleteDelegate((object)a);
+                m_WriteCompleteDelegate(a);
                 return;
             }
         }
 
         public void WriteStatusAvailable(object a) {
             if (m_WriteStatusAvailableDelegate != null) {
-                m_WriteStatusAvailableDelegate((object)a);
+                m_WriteStatusAvailableDelegate(a);
                 return;
             }
         }
 
         public void PnPAddNotification(object a) {
             if (m_PnPAddNotificationDelegate != null) {
-                m_PnPAddNotificationDelegate((object)a);
+                m_PnPAddNotificationDelegate(a);
                 return;
             }
         }
 
         public void PnPRemoveNotification(object a) {
             if (m_PnPRemoveNotificationDelegate != null) {
-                m_PnPRemoveNotificationDelegate((object)a);
+                m_PnPRemoveNotificationDelegate(a);
                 return;
             }
         }
