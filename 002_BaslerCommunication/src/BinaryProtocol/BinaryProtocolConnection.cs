@@ -1020,21 +1020,21 @@ namespace Basler.Communication.BinaryProtocol
                     Disconnect();
                 }
                 UsbDeviceIndentifier device;
-                bool New = false;
+                bool found = false;
                 if (_externalIgnoreUsbPnpEvents)
                 {
                     USBListener.UpdateConnectedUSB();
                 }
 
-                New = USBListener.USBDevice(modelName, serialNumber, out device);
+                found = USBListener.USBDevice(modelName, serialNumber, out device);
 
-                if (!New || !device.Discoverd)
+                if (!found || !device.Discoverd)
                 {
                     USBListener.UpdateConnectedUSB();
-                    New = USBListener.USBDevice(modelName, serialNumber, out device);
+                    found = USBListener.USBDevice(modelName, serialNumber, out device);
                 }
 
-                if (New && device.CanConnect)
+                if (found && device.CanConnect)
                 {
                     for (int i = 0; i < USB_CONNECT_ATTEMPT_DELAYS.Length; ++i)
                     {

@@ -203,7 +203,7 @@ namespace Basler.Communication.BinaryProtocol
                                                             kvp_length, data.Length - current_index));
                     }
 
-                    //pull away the stall bytes from the length
+                    //pull away the length bytes
                     current_index += 2;
                     kvp_length -= 2;
 
@@ -252,7 +252,7 @@ namespace Basler.Communication.BinaryProtocol
                                                             kvp_length, kvp_length_again));
                     }
 
-                    //pull away the stall bytes from the length
+                    //pull away the length bytes
                     current_index += 2;
                     kvp_length -= 2;
 
@@ -319,7 +319,7 @@ namespace Basler.Communication.BinaryProtocol
                         throw new Exception { Data = { { "ErrorCode", -5 } } };
                     }
 
-                    //pull away the stall bytes from the length
+                    //pull away the length bytes
                     current_index += 2;
                     kvp_length -= 2;
 

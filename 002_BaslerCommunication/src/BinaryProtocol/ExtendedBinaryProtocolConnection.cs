@@ -112,9 +112,9 @@ namespace Basler.Communication.BinaryProtocol
             // Values start as null and are replaced with whatever base Read returns, so a caller
             // must not treat these entries as the read data before the operation completes.
             ret.KVPs = new List<KeyValuePair>(Keys.Length);
-            foreach (uint keys in Keys)
+            foreach (uint key in Keys)
             {
-                ret.KVPs.Add(new KeyValuePair(keys, null));
+                ret.KVPs.Add(new KeyValuePair(key, null));
             }
 
             ret.Timeout = timeout;
