@@ -6,7 +6,7 @@ Public Class AcceptedDevices
 
     Private _certs As CertificateDetails2
 
-    Private Sub AcceptedCertificatesView_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
+    Private Sub AcceptedDevices_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
         Try
             ' If loading fails the grid stays empty, and the row checks in the button handlers
             ' then keep them from touching _certs.

@@ -194,10 +194,10 @@ Friend Class AppCommunications
 
                 e.Request = req
                 Dim saveArgs As New BaseBEProtocol.RequestSaveArgs
-                Dim tmp As New StartSaveArgs(e, saveArgs, bypassSecurity, showTxEvents, owner)
+                Dim startArgs As New StartSaveArgs(e, saveArgs, bypassSecurity, showTxEvents, owner)
                 ' The value passed is waitTimeMs / 2000 rounded by CInt to the nearest even
                 ' number: 3000 gives 2, 5000 gives 2, 1000 gives 0.
-                WaitView.Initialize("Saving", "Saving In Progress.....", "*EMPTY*", True, CInt(waitTimeMs / 2000), 1, True, AddressOf StartSaveProcess, tmp, False)
+                WaitView.Initialize("Saving", "Saving In Progress.....", "*EMPTY*", True, CInt(waitTimeMs / 2000), 1, True, AddressOf StartSaveProcess, startArgs, False)
                 ' The Forms timer ticks on the UI thread, so it keeps firing while the modal
                 ' dialog pumps messages. It must be started before ShowDialog blocks.
                 _saveTimer = New System.Windows.Forms.Timer With {.Interval = 1000}
@@ -206,7 +206,7 @@ Friend Class AppCommunications
 
                 ' StartSaveProcess stores result before it closes the dialog, so the value is
                 ' final once ShowDialog returns.
-                result = tmp.result
+                result = startArgs.result
 
                 _saveTimer.Stop()
                 _saveTimer = Nothing

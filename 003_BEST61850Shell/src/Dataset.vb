@@ -93,7 +93,7 @@ Public Class Dataset
                 Dim currentLogicalNodes As List(Of LogicalNodeData) = _controller.GetLogicalNodeDataForLDevice(fcda.LDInst, _controller.CurrentlyDisplayedTreeNode.IEDType, Nothing)
 
                 ' Check to see if there is only one logical node data for this combination of Prefix, Instance, and LNClass.
-                Dim nsLNs = From ln In currentLogicalNodes Where ln.Instance = fcda.LogicalNode.Instance AndAlso ln.Prefix = fcda.LogicalNode.Prefix AndAlso ln.LogicalNodeClass = fcda.LogicalNode.LogicalNodeClass Select ln
+                Dim matchingLNs = From ln In currentLogicalNodes Where ln.Instance = fcda.LogicalNode.Instance AndAlso ln.Prefix = fcda.LogicalNode.Prefix AndAlso ln.LogicalNodeClass = fcda.LogicalNode.LogicalNodeClass Select ln
 
                 ' If there is only 1 logical node that matches, then construct a LogicalNode data object with the proper LN_Type in the
                 ' DatasetDataDetails that we display.  However if there is more than 1 LN that matches this combination, then keep the LN_type as blank since we don't 
@@ -101,8 +101,8 @@ Public Class Dataset
                 Dim newLN As LogicalNodeData
                 ' The LN type is filled in only when exactly one node matches prefix, instance and
                 ' class. With zero matches or several, it is left empty.
-                If nsLNs.Count = 1 Then
-                    newLN = New LogicalNodeData(nsLNs(0).LogicalNodeType, fcda.LogicalNode.LogicalNodeClass, fcda.LogicalNode.Prefix, fcda.LogicalNode.Instance)
+                If matchingLNs.Count = 1 Then
+                    newLN = New LogicalNodeData(matchingLNs(0).LogicalNodeType, fcda.LogicalNode.LogicalNodeClass, fcda.LogicalNode.Prefix, fcda.LogicalNode.Instance)
                 Else
                     newLN = New LogicalNodeData(String.Empty, fcda.LogicalNode.LogicalNodeClass, fcda.LogicalNode.Prefix, fcda.LogicalNode.Instance)
                 End If
@@ -501,12 +501,12 @@ Public Class Dataset
             e.Effect = DragDropEffects.Move
 
             ' Drag scroll
-            Dim lastScrollTime As DateTime = DateTime.Now
+            Dim currentTime As DateTime = DateTime.Now
 
             ' Scrolling happens at most once every 250 ms. When the pointer is within 10 pixels of
             ' the top or bottom edge, the list moves one row.
-            If (lastScrollTime - _lastScrollTime).TotalMilliseconds > 250 Then
-                _lastScrollTime = lastScrollTime
+            If (currentTime - _lastScrollTime).TotalMilliseconds > 250 Then
+                _lastScrollTime = currentTime
                 Const SCROLL_THRESHOLD As Integer = 10
                 ' Scroll up or down...
 

@@ -607,9 +607,7 @@ Friend Class FileCompare
 
         con.Appearance.BackColor = Color.Yellow
         con.ApplyToRow = True
-        ' This literal must stay identical to NotEqualsign, or differing rows will not be
-        ' highlighted.
-        con.Value1 = "≠"
+        con.Value1 = NotEqualsign
         con.Condition = DevExpress.XtraGrid.FormatConditionEnum.Equal
         con.Column = uiCompareList.Columns(1)
         con.Appearance.Options.UseBackColor = True

@@ -224,7 +224,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub dgvSubscribedGooseDestinationView_TopRowChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub gvSubscribedGooseDestinationView_TopRowChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
         Handles gvSubscribedGooseDestinationView.TopRowChanged
         ' Scrolling the destination view moves the source view to the same top row, so paired rows
         ' stay side by side.

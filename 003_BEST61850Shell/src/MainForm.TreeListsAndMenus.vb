@@ -864,7 +864,7 @@ Partial Public Class MainForm
 
 #Region " Event Log Handlers "
     ' Log Text handler.
-    Private Sub Logtxt_TextChanged(sender As Object, e As EventArgs) Handles txtLog.TextChanged
+    Private Sub txtLog_TextChanged(sender As Object, e As EventArgs) Handles txtLog.TextChanged
         ' Keeps a copy of the log as RTF on every change, including the welcome line added in
         ' the constructor.
         _logRtfText = txtLog.Rtf

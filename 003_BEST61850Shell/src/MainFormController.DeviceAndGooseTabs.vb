@@ -511,12 +511,12 @@ Partial Public Class MainFormController
             _goosePublishDetails.Clear()
             For Each publish As GoosePublishData In ied.GoosePublishes
 
-                Dim goosePerCB = _sclManager.GetGoosePublishSize(publish.CBName, ied.Name, iedType, templateType)
+                Dim gooseSize = _sclManager.GetGoosePublishSize(publish.CBName, ied.Name, iedType, templateType)
 
                 ' Values must follow the declaration order of PublishedGooseColumnNames, because
                 ' the columns were added in that order.
                 publishGooseInfo.Rows.Add(publish.CBName,
-                                          goosePerCB,
+                                          gooseSize,
                                           publish.DataSetName,
                                           publish.ConfRev,
                                           publish.AppID,

@@ -42,11 +42,11 @@ Partial Public Class MainFormController
             Dim curCIDName As String = Nothing
             Dim curSCDName As String = Nothing
             PopulateCIDAndSCDVariables(nodeToValidate, curCIDName, curSCDName, Basler.BEST61850.Logic.SCLManager.IEDType.Workspace, Nothing)
-            Dim validateCID As Validated = Me.ValidateCID(nodeToValidate, curCIDName, curSCDName)
+            Dim result As Validated = Me.ValidateCID(nodeToValidate, curCIDName, curSCDName)
             ' Set after every validation of a node, whatever the result.
             WorkspaceChanged = True
 
-            Select Case validateCID
+            Select Case result
                 Case Validated.Yes
                     UpdateCIDIcon(nodeToValidate, LEDIcons.GreenLED)
                     Return Validated.Yes
@@ -104,20 +104,20 @@ Partial Public Class MainFormController
             Return Validated.Yes
         Else
 
-            Dim sb As String
+            Dim message As String
             If scdName Is Nothing Then
-                sb = "The following Report Controls have Report ID's that are longer than 65 characters"
+                message = "The following Report Controls have Report ID's that are longer than 65 characters"
             Else
-                sb = "The following Report Controls have Report ID's that are invalid or longer than 65 characters"
+                message = "The following Report Controls have Report ID's that are invalid or longer than 65 characters"
 
             End If
 
-            sb += vbCrLf & vbCrLf
+            message += vbCrLf & vbCrLf
             For Each name As String In invalidReportIDs
-                sb += name & vbCrLf
+                message += name & vbCrLf
             Next
 
-            MessageBox.Show(sb, "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(message, "Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return Validated.No
         End If
     End Function

@@ -405,10 +405,10 @@ Partial Public Class MainFormController
                 ' loop below appends under that root's FirstNode, so it must exist.
                 CreateNewWorkspace(False)
 
-                Dim openWorkspace As List(Of TreeNode) = _sclManager.OpenWorkspace(filename)
+                Dim workspaceNodes As List(Of TreeNode) = _sclManager.OpenWorkspace(filename)
 
                 'Retrieve the Workspace Nodes
-                For Each parentNode As TreeNode In openWorkspace
+                For Each parentNode As TreeNode In workspaceNodes
 
                     ' Only two levels are built: each IED under the root, and its sub nodes
                     ' under it. The cell values are name, icon and Basler flag.

@@ -135,11 +135,11 @@ Public Class PublishedGoose
 
     Private Sub btnAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAdd.Click
         Try
-            Dim text As String = String.Empty
+            Dim missingField As String = String.Empty
             If cboGSEControlDatSet.SelectedItem Is Nothing Then
                 ' The label caption is used as the field name in the message, and a non-empty
                 ' value marks the dataset as missing.
-                text = lblDataset.Text
+                missingField = lblDataset.Text
             End If
 
             ' Only new or renamed controls are checked for duplicates, so saving an unchanged name
@@ -150,8 +150,8 @@ Public Class PublishedGoose
                 checkGooseNameExists = True
             End If
 
-            If text.Length > 0 Then
-                MessageBox.Show(String.Format("{0} cannot be blank.", text), "Missing Field", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            If missingField.Length > 0 Then
+                MessageBox.Show(String.Format("{0} cannot be blank.", missingField), "Missing Field", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 ' btnAdd sets no DialogResult; only an accepted entry closes the dialog with OK,
                 ' so it stays open for correction.
                 Me.DialogResult = System.Windows.Forms.DialogResult.None
