@@ -21,7 +21,7 @@ Friend Class BEST61850PrivateDataBuilder
     ''' empty and unparsable cases raise events, and only when displayMessages is True.
     ''' </summary>
     Public Function GetBEST61850PrivateData(ByVal ied As tIED, Optional ByVal displayMessages As Boolean = True) As BEST61850PrivateData
-        Dim returnPrivacy As BEST61850PrivateData = Nothing
+        Dim result As BEST61850PrivateData = Nothing
         Try
             Dim iedInfoPosition As Integer = -1
             Dim iedInfoCount As Integer = 0
@@ -39,7 +39,7 @@ Friend Class BEST61850PrivateDataBuilder
                 ' without raising any event.
                 If iedInfoPosition <> -1 AndAlso iedInfoCount = 1 Then
                     If ied.Private(iedInfoPosition).Any.Count >= 1 Then
-                        returnPrivacy = GetBEST61850PrivateData(ied.Private(iedInfoPosition))
+                        result = GetBEST61850PrivateData(ied.Private(iedInfoPosition))
                     ElseIf displayMessages Then
                         RaiseEvent PrivateError("Error Getting Private Section: No private section exists.")
                     End If
@@ -53,7 +53,7 @@ Friend Class BEST61850PrivateDataBuilder
             End If
             Return Nothing
         End Try
-        Return returnPrivacy
+        Return result
     End Function
 
     ''' <summary>
@@ -61,7 +61,7 @@ Friend Class BEST61850PrivateDataBuilder
     ''' ignores case.
     ''' </summary>
     Private Function GetBEST61850PrivateData(ByVal sclPrivateNode As tPrivate) As BEST61850PrivateData
-        Dim returnPrivacy As New BEST61850PrivateData
+        Dim result As New BEST61850PrivateData
         If sclPrivateNode IsNot Nothing Then
             If sclPrivateNode.type.ToUpper = BEST61850PrivateDataType.BE_IedInfo2.ToString.ToUpper Then
                 If sclPrivateNode.Any.Count >= 1 Then
@@ -73,7 +73,7 @@ Friend Class BEST61850PrivateDataBuilder
                     Next
                     ' Counting first sizes the array exactly. With no subscriptions ReDim to
                     ' -1 leaves an empty array, not Nothing.
-                    ReDim returnPrivacy.GooseSubscription(gooseSubsCribeCount - 1)
+                    ReDim result.GooseSubscription(gooseSubsCribeCount - 1)
 
                     Dim gooseSubsCribeItemPosition As Integer = 0
                     For Each currentChildNode As XmlNode In sclPrivateNode.Any
@@ -81,61 +81,61 @@ Friend Class BEST61850PrivateDataBuilder
                         If currentChildNode.LocalName.ToLower = "best61850data" Then
                             Dim childAttributes As XmlAttributeCollection = currentChildNode.Attributes
 
-                            returnPrivacy.BEST61850Data = New BEST61850Data
-                            returnPrivacy.BEST61850Data.manufacturer = childAttributes.ItemOf("manufacturer").Value
-                            returnPrivacy.BEST61850Data.deviceName = childAttributes.ItemOf("deviceName").Value
-                            returnPrivacy.BEST61850Data.templateName = childAttributes.ItemOf("templateName").Value
-                            returnPrivacy.BEST61850Data.styleNumber = childAttributes.ItemOf("styleNumber").Value
-                            returnPrivacy.BEST61850Data.icdFileVersion = childAttributes.ItemOf("icdFileVersion").Value
+                            result.BEST61850Data = New BEST61850Data
+                            result.BEST61850Data.manufacturer = childAttributes.ItemOf("manufacturer").Value
+                            result.BEST61850Data.deviceName = childAttributes.ItemOf("deviceName").Value
+                            result.BEST61850Data.templateName = childAttributes.ItemOf("templateName").Value
+                            result.BEST61850Data.styleNumber = childAttributes.ItemOf("styleNumber").Value
+                            result.BEST61850Data.icdFileVersion = childAttributes.ItemOf("icdFileVersion").Value
                             Try
                                 ' An absent BEST61850CCVersion attribute makes ItemOf return
                                 ' Nothing, and the resulting exception selects the "VER=01"
                                 ' default. Any other missing attribute throws out to the
                                 ' public overload, which reports it and returns Nothing.
-                                returnPrivacy.BEST61850Data.BEST61850CCVersion = childAttributes.ItemOf("BEST61850CCVersion").Value
+                                result.BEST61850Data.BEST61850CCVersion = childAttributes.ItemOf("BEST61850CCVersion").Value
                             Catch ex As Exception
-                                returnPrivacy.BEST61850Data.BEST61850CCVersion = "VER=01"
+                                result.BEST61850Data.BEST61850CCVersion = "VER=01"
                             End Try
 
                         ElseIf currentChildNode.LocalName.ToLower = "gooseSubscription".ToLower Then
                             Dim gooseChildAttributes As XmlAttributeCollection = currentChildNode.Attributes
 
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition) = New GooseSubscription
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).iedName = gooseChildAttributes.ItemOf("iedName").Value
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).ldInst = gooseChildAttributes.ItemOf("ldInst").Value
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).cbName = gooseChildAttributes.ItemOf("cbName").Value
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).datSet = gooseChildAttributes.ItemOf("datSet").Value
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).confRev = gooseChildAttributes.ItemOf("confRev").Value
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).mAddr = gooseChildAttributes.ItemOf("mAddr").Value
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).appId = gooseChildAttributes.ItemOf("appId").Value
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).goCbRef = gooseChildAttributes.ItemOf("goCbRef").Value
-                            returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).datSetRef = gooseChildAttributes.ItemOf("datSetRef").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition) = New GooseSubscription
+                            result.GooseSubscription(gooseSubsCribeItemPosition).iedName = gooseChildAttributes.ItemOf("iedName").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition).ldInst = gooseChildAttributes.ItemOf("ldInst").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition).cbName = gooseChildAttributes.ItemOf("cbName").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition).datSet = gooseChildAttributes.ItemOf("datSet").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition).confRev = gooseChildAttributes.ItemOf("confRev").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition).mAddr = gooseChildAttributes.ItemOf("mAddr").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition).appId = gooseChildAttributes.ItemOf("appId").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition).goCbRef = gooseChildAttributes.ItemOf("goCbRef").Value
+                            result.GooseSubscription(gooseSubsCribeItemPosition).datSetRef = gooseChildAttributes.ItemOf("datSetRef").Value
 
                             Dim gooseRxEntryPosition As Integer = 0
                             ' Reserves one entry per child node, even for children without a
                             ' tdlString. Entry indexes then stay equal to child positions,
                             ' which the update path treats as positions of members in the
                             ' publisher's dataset.
-                            ReDim returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(currentChildNode.ChildNodes.Count - 1)
+                            ReDim result.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(currentChildNode.ChildNodes.Count - 1)
                             For Each currentGooseChildNode As XmlNode In currentChildNode.ChildNodes
-                                returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition) = New GooseRxEntry
+                                result.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition) = New GooseRxEntry
                                 ' A child without tdlString is kept as a blank placeholder so
                                 ' that later entries keep their index.
                                 If currentGooseChildNode.Attributes("tdlString") IsNot Nothing Then
-                                    returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition).tdlString = currentGooseChildNode.Attributes("tdlString").Value
-                                    returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition).lnClass = currentGooseChildNode.Attributes("lnClass").Value
-                                    returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition).lnInst = If(currentGooseChildNode.Attributes("lnInst") Is Nothing, "", currentGooseChildNode.Attributes("lnInst").Value)
+                                    result.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition).tdlString = currentGooseChildNode.Attributes("tdlString").Value
+                                    result.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition).lnClass = currentGooseChildNode.Attributes("lnClass").Value
+                                    result.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition).lnInst = If(currentGooseChildNode.Attributes("lnInst") Is Nothing, "", currentGooseChildNode.Attributes("lnInst").Value)
 
                                     Dim strPrefix As String = String.Empty
                                     If currentGooseChildNode.Attributes("prefix") IsNot Nothing Then strPrefix = (currentGooseChildNode.Attributes("prefix").Value)
-                                    returnPrivacy.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition).prefix = strPrefix
+                                    result.GooseSubscription(gooseSubsCribeItemPosition).GooseRxEntry(gooseRxEntryPosition).prefix = strPrefix
                                 End If
                                 gooseRxEntryPosition += 1
                             Next
                             gooseSubsCribeItemPosition += 1
                         End If
                     Next
-                    Return returnPrivacy
+                    Return result
                 End If
             End If
         End If

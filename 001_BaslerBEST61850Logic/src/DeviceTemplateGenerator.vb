@@ -41,14 +41,14 @@ Friend Class DeviceTemplateGenerator
             Dim newTemplate As SCL = Nothing 'The return value
             Try
 
-                Dim baseDB As MemoryStream = database.GetTemplateICD(deviceName)
+                Dim baseICDStream As MemoryStream = database.GetTemplateICD(deviceName)
                 'Load the most recent updates for the template
                 Dim updateList As List(Of DeviceTemplateUpdate) = GetTemplateUpdates(database,
                                                                                     deviceName,
                                                                                     templateName)
 
                 'Load the base SCL as an XDocument
-                Dim newDoc As XElement = XElement.Load(baseDB)
+                Dim newDoc As XElement = XElement.Load(baseICDStream)
                 ' SCL elements are in this namespace, so element names must be qualified with
                 ' it; unqualified names would match nothing and no update would take effect.
                 Dim ns As XNamespace = "http://www.iec.ch/61850/2003/SCL"

@@ -194,10 +194,10 @@ Friend Class WorkspaceDB
 			End Using
 		End If
 		For Each cid As tCID In cids.CID
-			Dim scl As String = Generic.GetXMLForDBFromCID(cid.SCL)
+			Dim xmlLiteral As String = Generic.GetXMLForDBFromCID(cid.SCL)
 			If ExecuteNonQuery(String.Format("INSERT INTO CID (ID, SCDID, Name, IsBasler, Icon, TreePosition, XML) " & _
 			   "VALUES ('{0}', {1}, '{2}', {3}, {4}, 0, {5})", _
-			   Guid.NewGuid.ToString(), scdID, Generic.FixString(cid.Name), Generic.FixBoolean(cid.IsBasler), CType(cid.Icon, Integer), scl)) <> 1 Then
+			   Guid.NewGuid.ToString(), scdID, Generic.FixString(cid.Name), Generic.FixBoolean(cid.IsBasler), CType(cid.Icon, Integer), xmlLiteral)) <> 1 Then
 				Return False
 			End If
 		Next
