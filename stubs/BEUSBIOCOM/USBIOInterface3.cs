@@ -1,10 +1,10 @@
-// Stands in for the USBIO driver's COM server (the object behind 005's USBIOInterface3Class). There is no
+// Stands in for the USBIO driver's COM server (the object behind USBIOCOMInterOp's USBIOInterface3Class). There is no
 // COM and no USBIO driver here: it enumerates no device, and every call on a device reports that none is open.
 namespace System.Com.BaslerElectric.BEUSBIOCOM
 {
     public class USBIOInterface3
     {
-        /// <summary>Status codes as 005's USBIOCOM_ERR_CODES numbers them.</summary>
+        /// <summary>Status codes as USBIOCOMInterOp's USBIOCOM_ERR_CODES numbers them.</summary>
         public const int Success = 0, DeviceNotFound = 1, DeviceNotOpen = 2;
 
         private bool open;

@@ -1,5 +1,5 @@
 // Stands in for the device (a protection relay), which can't be had here: it answers the binary protocol
-// over TCP with 002's own packet classes. ModelName gives the model (binary protocol version 1); Read and
+// over TCP with BaslerCommunication's own packet classes. ModelName gives the model (binary protocol version 1); Read and
 // Edit work on a store of keys and values, kept as the bytes an Edit sent. Logon (Security command or the
 // Login key), Port Access, the CID key kept in a file, the TLS upgrade and UDP discovery are as a device has them.
 using System;

@@ -17,7 +17,7 @@ namespace Basler.Communication.BinaryProtocol
             ConnectionInUse,
             Unknown,
             Timeout,
-            /// <summary>The name 004 gives a serial connect that times out (the device answers at another baud rate).</summary>
+            /// <summary>The name BaslerBESTCOMSCommunications gives a serial connect that times out (the device answers at another baud rate).</summary>
             SerialPortBaudrateMismatch = Timeout
         }
 

@@ -42,7 +42,7 @@ Public Class CommMetrics
     SerialFraming_ReadUntilSize
     SerialFraming_WriteFrame
     HighLevelResetRequested
-    ' The names the program (003) uses; Open and Closed have no other name.
+    ' The names the program (BEST61850Shell) uses; Open and Closed have no other name.
     eCommStateOpen
     eCommStateClosed
     eCommStateInitializing = InitializingConnection
