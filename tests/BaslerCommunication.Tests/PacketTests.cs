@@ -30,7 +30,7 @@ public class PacketTests
     }
 
     /// <summary>
-    /// A continuation's first entry extends the last entry, also where its key stands earlier too;
+    /// A continuation's first entry extends the last entry, even where its key also stands earlier;
     /// into a packet with no entries, each entry is added as it comes, key 0 included.
     /// </summary>
     [Fact]
