@@ -721,11 +721,11 @@ Public Class tServiceWithMax
 
     ''' <summary>
     ''' max has no DefaultValue and no Specified companion, so it is always written, even when
-    ''' it is 0. An element read without a max attribute leaves it at 0, the UInteger default.
+    ''' it is 0. An element read without a max attribute leaves it at 1, the field's starting value.
     ''' The XmlInclude lines on this class let a member declared as tServiceWithMax hold any of
     ''' the four listed subclasses.
     ''' </summary>
-    Private _max As UInteger
+    Private _max As UInteger = 1
 
     ''' <summary>
     ''' The max attribute value of this element is the number of control blocks of this type that the IED can hold. If no value is indicated or access point name is 
