@@ -268,8 +268,11 @@ Public MustInherit Class BaseDeviceRules
                 Dim ln As tLN = server.LDevice(0).LN(x)
                 If ln.lnClass = lnClass AndAlso ln.inst = inst Then
                     Dim found As Boolean = False
-                    ' The matching LN must have a DOI collection. Unlike the remove method, a
-                    ' Nothing DOI is not skipped here, and Count() on it throws.
+                    ' A matching LN without a DOI collection gets an empty one, so the new DOI
+                    ' can be added to it below.
+                    If ln.DOI Is Nothing Then
+                        server.LDevice(0).LN(x).DOI = New tDOI() {}
+                    End If
                     For y = 0 To ln.DOI.Count() - 1
                         found = False ' If we found the matching doi
                         Dim doi1 As tDOI = ln.DOI(y)
@@ -490,7 +493,7 @@ Public MustInherit Class BaseDeviceRules
                 ' ignoring case, so it lands after any equal lnTypes. For example, with LLN0
                 ' and PTOC1 present, MMXU1 is inserted at index 1. This keeps the order only
                 ' if the existing list is already sorted by lnType.
-                For lnIndex = 0 To server.LDevice(0).LN.Count()
+                For lnIndex = 0 To server.LDevice(0).LN.Count() - 1
                     ' Find where the current LN ought to be
                     If lnIndex < server.LDevice(0).LN.Count AndAlso server.LDevice(0).LN(lnIndex).lnType.ToUpper() > sourceServer.LDevice(0).LN(sourceLNId).lnType.ToUpper() Then
                         Exit For
