@@ -400,6 +400,7 @@ Public Class Best61850DB
                             scdID = String.Format(" = '{0}'", dr("ID").ToString)
                         Else
                             RaiseEvent DatabaseError(String.Format("Error Deleting Template {0}: SCD name requested, but it does not exist.", scdName))
+                            Return False
                         End If
                     End If
                     cmd.CommandText = String.Format("DELETE FROM TemplateCID WHERE [Name] = '{0}' AND TemplateSCDID {1}", FixString(cidName), scdID)
@@ -555,7 +556,9 @@ Public Class Best61850DB
 
                         cmd.CommandText = String.Format("SELECT ID FROM TemplateCID WHERE [Name] = '{0}' AND TemplateSCDID IS NULL", FixString(cidName))
                         Using cdr As SqlCeDataReader = cmd.ExecuteReader()
-                            If cdr.Read Then
+                            ' An ungrouped row of that name is updated only for an ungrouped CID;
+                            ' a CID for a group that was not found above gets a row of its own.
+                            If cdr.Read AndAlso templateSCDID = "Null" Then
                                 cmd.CommandText = String.Format("UPDATE TemplateCID SET XML = @xml, DateModified = '{0}' WHERE ID = '{1}'", Now(), cdr("ID").ToString)
                                 cmd.Parameters.Add("@xml", System.Data.SqlDbType.Image).Value = xmlBytes
                                 cmd.ExecuteNonQuery()
