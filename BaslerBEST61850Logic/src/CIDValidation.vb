@@ -1097,6 +1097,7 @@ Friend Class CIDValidation
 
         ' The setting group control block sums the fixed sizes of its five DAs.
         If doTypeID = "SGCB" AndAlso fc = tFCEnum.SP Then
+            byteCount = 0
             'ActSG
             byteCount += GetDAByteCount("ActSG",
                                         Nothing,
@@ -1549,7 +1550,7 @@ Friend Class CIDValidation
                                     ' LN, so the same intAddr may appear under two different LNs.
                                     Dim intAddrsAlreadyUsed As New List(Of String)
                                     For Each extRef As tExtRef In LN.Inputs.ExtRef
-                                        Dim parts() As String = extRef.intAddr.Split("$"c)
+                                        Dim parts() As String = If(extRef.intAddr, String.Empty).Split("$"c)
                                         Dim LNodeTypeValid As Boolean = False
 
                                         'Make sure intAddr is populated
@@ -1621,7 +1622,7 @@ Friend Class CIDValidation
                                                                                                     checkPartsValue = String.Format("{0}.{1}", parts(4), parts(5))
                                                                                                 End If
 
-                                                                                                Dim daReturn As SCLManager.DATypeReturn = SCLManager.GetDAType(doType, checkPartsValue, dataTypeTemplates, parts(1))
+                                                                                                Dim daReturn As SCLManager.DATypeReturn = SCLManager.GetDAType(sdoType, checkPartsValue, dataTypeTemplates, parts(1))
                                                                                                 If daReturn.daType IsNot Nothing OrElse daReturn.bType IsNot Nothing Then
                                                                                                     LNodeTypeValid = True
                                                                                                 End If
@@ -1880,7 +1881,8 @@ Friend Class CIDValidation
 
                                                                     Case "BOOLEAN"
                                                                         Dim bResult As Byte
-                                                                        If Not Byte.TryParse(valItem.Value, bResult) Then
+                                                                        Dim boolResult As Boolean
+                                                                        If Not Boolean.TryParse(valItem.Value, boolResult) AndAlso Not Byte.TryParse(valItem.Value, bResult) Then
                                                                             RaiseEvent ValidationError(String.Format(
                                                                                                           "{0}${1}${2} contains invalid value ""{3}"" of type {4}",
                                                                                                           LN.lnType,
