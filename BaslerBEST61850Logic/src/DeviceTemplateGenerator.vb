@@ -124,11 +124,15 @@ Friend Class DeviceTemplateGenerator
                 ' Saving to a temporary file and deserializing it turns the edited XElement
                 ' into the classed SCL. If the root does not cast to SCL, newTemplate stays
                 ' Nothing and the header steps are skipped.
-                newDoc.Save(tempPath)
-                newTemplate = Nothing
-                Using sr As New StreamReader(tempPath)
-                    newTemplate = TryCast(sclSerializer.Deserialize(sr), SCL)
-                End Using
+                Try
+                    newDoc.Save(tempPath)
+                    newTemplate = Nothing
+                    Using sr As New StreamReader(tempPath)
+                        newTemplate = TryCast(sclSerializer.Deserialize(sr), SCL)
+                    End Using
+                Finally
+                    IO.File.Delete(tempPath)
+                End Try
 
                 If newTemplate IsNot Nothing Then
                     ' The highest version this code can build comes from the rules' ICD
@@ -261,9 +265,11 @@ Friend Class DeviceTemplateGenerator
                 If rdr.Read() Then
                     productID = rdr("ID").ToString()
                 Else
+                    rdr.Close()
                     log.ErrorFormat("Error getting the ID for '{0}' from the database.", deviceName)
                     Throw New Exception()
                 End If
+                rdr.Close()
 
                 ' Now do a query for the DefaultICDUpdateTable table with a productID
                 ' and template name equal to the style.
