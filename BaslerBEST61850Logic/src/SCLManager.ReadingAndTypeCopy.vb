@@ -138,6 +138,7 @@ Partial Public Class SCLManager
                                                                         If ent.prefix = gs.prefix AndAlso _
                                                                             ent.lnClass = gs.lnClass AndAlso _
                                                                             ent.lnInst = gs.lnInst AndAlso _
+                                                                            gs.intAddr IsNot Nothing AndAlso _
                                                                             ent.tdlString.Contains(gs.intAddr) Then
 
                                                                             cbName = gsubs.cbName
@@ -201,6 +202,7 @@ Partial Public Class SCLManager
                                                 Dim foundGSE As Boolean = False
                                                 If cid.SCL.Communication Is Nothing = False Then
                                                     For Each sub1 As tSubNetwork In cid.SCL.Communication.SubNetwork
+                                                        If sub1.ConnectedAP Is Nothing Then Continue For
                                                         For Each ap As tConnectedAP In sub1.ConnectedAP
                                                             ' Only GSE entries of this IED's connected APs are
                                                             ' considered, matched on ldInst and control block
@@ -273,10 +275,14 @@ Partial Public Class SCLManager
                                         rc.RptEnabled = New tRptEnabled
                                     End If
 
+                                    ' A report control without TrgOps reads as one with no trigger
+                                    ' option set. Unlike RptEnabled, none is stored on it.
+                                    Dim trgOps As tTrgOps = If(rc.TrgOps, New tTrgOps)
+
                                     reportControlList.Add(New ReportControlData(rc.name, rc.confRev, rc.datSet, rc.intgPd, rc.rptID, _
-                                                                                rc.buffered, rc.bufTime, rc.TrgOps.dchg, rc.TrgOps.qchg, rc.TrgOps.dupd, _
+                                                                                rc.buffered, rc.bufTime, trgOps.dchg, trgOps.qchg, trgOps.dupd, _
                                                                                 rc.OptFields.seqNum, rc.OptFields.timeStamp, rc.OptFields.dataSet, rc.OptFields.reasonCode, _
-                                                                                rc.OptFields.entryID, rc.OptFields.configRef, rc.TrgOps.period, rc.OptFields.dataRef, _
+                                                                                rc.OptFields.entryID, rc.OptFields.configRef, trgOps.period, rc.OptFields.dataRef, _
                                                                                 rc.RptEnabled.max))
                                 Next
                             End If
@@ -390,9 +396,10 @@ Partial Public Class SCLManager
         End Try
     End Function
     Public Function GetSCL(ByVal xml As System.Xml.XmlDocument) As SCL
+        Dim tempFile As String = Nothing
         Try
             ' XmlSerializer reads from this temporary file, not from the in-memory document.
-            Dim tempFile As String = System.IO.Path.GetTempFileName
+            tempFile = System.IO.Path.GetTempFileName
             xml.Save(tempFile)
 
             Dim sclObject As System.Object
@@ -414,6 +421,8 @@ Partial Public Class SCLManager
         Catch ex As Exception
             RaiseEvent SCLErrorWithException("Error Getting File.", ex)
             Return Nothing
+        Finally
+            If tempFile IsNot Nothing AndAlso IO.File.Exists(tempFile) Then IO.File.Delete(tempFile)
         End Try
     End Function
 #End Region
