@@ -100,6 +100,7 @@ Partial Public Class SCLManager
                             Dim server = TryCast(s_, tServer)
                             If server IsNot Nothing Then
                                 For Each LDevice In server.LDevice
+                                    If LDevice.LN Is Nothing Then Continue For
                                     For Each LN In LDevice.LN
                                         If LN.Inputs IsNot Nothing AndAlso LN.Inputs.ExtRef IsNot Nothing Then
                                             Dim baslerExtRefPrivateDataList As BaslerExtRefDataPrivate = ExtRefPrivateBuilder.GetBaslerExtRefPrivateData(LN.Inputs)
@@ -294,12 +295,13 @@ Partial Public Class SCLManager
                         ' Nested SDI names are joined with "$" to build the path stored in
                         ' DeadbandDetails. For example, SDI "phsA" containing SDI "cVal" with
                         ' a "db" DAI yields the path "phsA$cVal" under the DOI name.
+                        Dim childPath As String
                         If Not String.IsNullOrWhiteSpace(SDIName) Then
-                            SDIName = String.Format("{0}${1}", SDIName, sSDI.name)
+                            childPath = String.Format("{0}${1}", SDIName, sSDI.name)
                         Else
-                            SDIName = sSDI.name
+                            childPath = sSDI.name
                         End If
-                        list.AddRange(FindDeadBands(sSDI, DOIName, SDIName, LNInst))
+                        list.AddRange(FindDeadBands(sSDI, DOIName, childPath, LNInst))
                     End If
                 End If
             Next
@@ -714,9 +716,11 @@ Partial Public Class SCLManager
                                 If LDevice.LN0 IsNot Nothing Then
                                     lNodes.Add(New LogicalNodeData(LDevice.LN0.lnType, LDevice.LN0.lnClass, String.Empty, LDevice.LN0.inst.ToString()))
                                 End If
-                                For Each LN In LDevice.LN
-                                    lNodes.Add(New LogicalNodeData(LN.lnType, LN.lnClass, LN.prefix, LN.inst.ToString()))
-                                Next
+                                If LDevice.LN IsNot Nothing Then
+                                    For Each LN In LDevice.LN
+                                        lNodes.Add(New LogicalNodeData(LN.lnType, LN.lnClass, LN.prefix, LN.inst.ToString()))
+                                    Next
+                                End If
                                 foundLDevice = True
                                 Exit For
                             End If
