@@ -669,8 +669,8 @@ Partial Public Class SCLManager
     Private Shared Sub PopulateDataTagsForDOType(ByRef dataTags As List(Of DataTags), ByVal doType As tDOType, ByVal doName As String, ByVal fcda As tFCDA,
                                                  ByVal lnType As String, ByVal dataTypeTemplates As tDataTypeTemplates)
 
-        ' SDOs are followed recursively to any depth. doName is passed on unchanged, so tags from
-        ' nested SDOs carry the outer DO name and a DA name without the SDO names in between.
+        ' SDOs are followed recursively to any depth. Each SDO name is appended to doName, so tags
+        ' from nested SDOs carry the dot-delimited DO/SDO path.
         For Each item As Object In doType.Items
             Dim sdo As tSDO = TryCast(item, tSDO)
 
@@ -679,7 +679,7 @@ Partial Public Class SCLManager
                 ' lnType.
                 Dim sdoType As tDOType = GetDOType(doType, sdo.name, dataTypeTemplates)
 
-                PopulateDataTagsForDOType(dataTags, sdoType, doName, fcda, lnType, dataTypeTemplates)
+                PopulateDataTagsForDOType(dataTags, sdoType, String.Format("{0}.{1}", doName, sdo.name), fcda, lnType, dataTypeTemplates)
             Else
                 Dim da As tDA = TryCast(item, tDA)
 
@@ -802,7 +802,7 @@ Partial Public Class SCLManager
         For Each sn As tSubNetwork In cid.SCL.Communication.SubNetwork
             For Each connectedAp As tConnectedAP In sn.ConnectedAP
                 Dim gseList As New List(Of tGSE)
-                For Each gse As tGSE In connectedAp.GSE
+                For Each gse As tGSE In If(connectedAp.GSE, New tGSE() {})
                     'make sure gse exists exists, otherwise there's no need to check for other elements
                     If gse.cbName = goosePublishName Then
                         ' removeStatus is not reset for each access point. After the first match,
