@@ -533,7 +533,7 @@ Partial Public Class SCLManager
 
         Select Case iedType
             Case IEDType.Template
-                _db.RenameTemplateCID(oldCIDName, newCIDName, scdName)
+                retVal = _db.RenameTemplateCID(oldCIDName, newCIDName, scdName)
             Case Else
                 If scdName Is Nothing Then
                     'cid is not in a SCD
@@ -798,7 +798,7 @@ Partial Public Class SCLManager
                             ' FileMode.Open throws on a missing file. The Catch below then
                             ' turns that into an error event and a False result for the whole
                             ' call.
-                            Using xmlStream As New FileStream(filename, FileMode.Open)
+                            Using xmlStream As New FileStream(filename, FileMode.Open, FileAccess.Read)
                                 sclDoc = TryCast(_sclSerializer.Deserialize(xmlStream), SCL)
                             End Using
 
