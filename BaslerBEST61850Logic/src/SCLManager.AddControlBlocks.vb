@@ -159,6 +159,8 @@ Partial Public Class SCLManager
 
         Dim pass As Boolean = False
         Dim ldInst As String = BASLER_LDEVICE_INST
+        Dim gseOwner As tConnectedAP = Nothing
+        Dim gseBefore As tGSE() = Nothing
         ' Only subnetworks of type 8-MMS are searched. Within them only the ConnectedAP whose
         ' iedName equals the first IED's name is used.
         For Each subNetwork As tSubNetwork In cid.SCL.Communication.SubNetwork
@@ -190,6 +192,8 @@ Partial Public Class SCLManager
                         End If
 
                         ' The new GSE goes at index numGse, one past the last existing entry.
+                        gseOwner = connectedAP
+                        gseBefore = connectedAP.GSE
                         ReDim Preserve connectedAP.GSE(numGse)
                         connectedAP.GSE(numGse) = New tGSE
                         With connectedAP.GSE(numGse)
@@ -280,6 +284,7 @@ Partial Public Class SCLManager
                                             ' against the LN0 GSEControl names rather than the
                                             ' Communication GSE cbNames.
                                             If (goose.name = goosePublishData.CBName) Then
+                                                gseOwner.GSE = gseBefore
                                                 RaiseEvent SCLError($"Control Block name {goosePublishData.CBName} is already in use.")
                                                 Return False
                                             End If
