@@ -56,6 +56,8 @@ Partial Public Class SCLManager
                                             ' A new tInputs gets a one-element array, so the
                                             ' shared Count - 1 indexing below addresses slot 0.
                                             ReDim ln.Inputs.ExtRef(0) 'create a new array
+                                        ElseIf ln.Inputs.ExtRef Is Nothing Then
+                                            ReDim ln.Inputs.ExtRef(0) 'create a new array
                                         Else
                                             ' An upper bound of Count grows the array by one
                                             ' element. For example, 3 entries (indices 0..2)
@@ -195,6 +197,7 @@ Partial Public Class SCLManager
     Public Function ClearWorkspace() As Boolean
         _cidList.Clear()
         _scdList.Clear()
+        Return True
     End Function
 
     Public Function OpenWorkspace(ByVal fileName As String) As List(Of TreeNode)
@@ -500,8 +503,8 @@ Partial Public Class SCLManager
             Else
                 'get scd.  Validate all cids in scd.
                 For Each scdObj As tSCD In _scdList.SCD
-                    ' The group is the first SCD containing a CID named cidName.
-                    If scdObj.CIDs.Contains(cidName) Then
+                    ' The group is the SCD named scdName, if it contains a CID named cidName.
+                    If scdObj.Name = scdName AndAlso scdObj.CIDs.Contains(cidName) Then
                         For Each scdCid As tCID In scdObj.CIDs.CID
                             cidSCLList.Add(scdCid.SCL)
                         Next
@@ -550,7 +553,7 @@ Partial Public Class SCLManager
 
     ''' <summary>
     ''' The CID is checked against the other CIDs of its group: the standalone CIDs, or the
-    ''' first SCD containing cidName.
+    ''' SCD named scdName.
     ''' </summary>
     Public Function ValidateBEST61850PrivateSection(ByVal cidName As String, ByRef cidNeededList As CIDNames, Optional ByVal scdName As String = Nothing, Optional ByVal displayMessages As Boolean = True) As Boolean
         Dim cid As tCID = GetCID(cidName, scdName, IEDType.Workspace, TemplateType.User, displayMessages)
@@ -578,7 +581,7 @@ Partial Public Class SCLManager
     End Function
 
     ''' <summary>
-    ''' Returns an empty list when scdName is given but no SCD contains cidName.
+    ''' Returns an empty list when scdName is given but no SCD of that name contains cidName.
     ''' </summary>
     Private Function GetCIDList(ByVal cid As tCID, ByVal cidName As String, ByVal scdName As String, ByVal displayMessages As Boolean) As List(Of tCID)
         Dim cidList As New List(Of tCID)
@@ -586,7 +589,7 @@ Partial Public Class SCLManager
             _cidList.CID.ForEach(AddressOf cidList.Add)
         Else
             For Each scdObj As tSCD In _scdList.SCD
-                If scdObj.CIDs.Contains(cidName) Then
+                If scdObj.Name = scdName AndAlso scdObj.CIDs.Contains(cidName) Then
                     scdObj.CIDs.CID.ForEach(AddressOf cidList.Add)
                     Exit For
                 End If
