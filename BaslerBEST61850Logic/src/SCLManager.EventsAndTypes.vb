@@ -258,11 +258,11 @@ Partial Public Class SCLManager
                                                 ' An empty or whitespace SDIName means the db
                                                 ' attribute sits directly under the DOI.
                                                 If String.IsNullOrWhiteSpace(SDIName) Then
-                                                    ' Every item in doi.Items is cast to tDAI, so this
-                                                    ' path expects a DOI holding only DAIs. Any other
-                                                    ' item type throws.
-                                                    For Each dai As tDAI In doi.Items
-                                                        If dai.name = "db" Then
+                                                    ' Only tDAI items in doi.Items are checked; any
+                                                    ' other item type is skipped.
+                                                    For Each item In doi.Items
+                                                        Dim dai = TryCast(item, tDAI)
+                                                        If dai IsNot Nothing AndAlso dai.name = "db" Then
                                                             ' Only the first Val is written, so the DAI must
                                                             ' already have one.
                                                             dai.Val(0).Value = Value
@@ -270,12 +270,14 @@ Partial Public Class SCLManager
                                                         End If
                                                     Next
                                                 Else
-                                                    ' Here every item must be a tSDI, for the same
-                                                    ' reason.
-                                                    For Each sdi As tSDI In doi.Items
-                                                        If sdi.name = SDIName Then
-                                                            For Each dai As tDAI In sdi.Items
-                                                                If dai.name = "db" Then
+                                                    ' Here only tSDI items are checked, in the same
+                                                    ' way.
+                                                    For Each item In doi.Items
+                                                        Dim sdi = TryCast(item, tSDI)
+                                                        If sdi IsNot Nothing AndAlso sdi.name = SDIName Then
+                                                            For Each subItem In sdi.Items
+                                                                Dim dai = TryCast(subItem, tDAI)
+                                                                If dai IsNot Nothing AndAlso dai.name = "db" Then
                                                                     dai.Val(0).Value = Value
                                                                     Return True
                                                                 End If
