@@ -96,7 +96,7 @@ Partial Public Class SCLManager
                 ' SCLError unless displayMessages is False.
                 If scdName Is Nothing Then
                     WorkspaceCID = GetEasyIED(GetWorkspaceCID(name, displayMessages))
-                Else
+                ElseIf _scdList.Contains(scdName) Then
                     ' Inside an SCD, the first EasyIED whose Name equals name is returned. No
                     ' match returns Nothing and raises no message.
                     For Each cid As EasyIED In WorkspaceSCD(scdName).EasyIED
@@ -324,7 +324,7 @@ Partial Public Class SCLManager
             RaiseEvent AddMessageToLog(String.Format("New CID {0} Added!", newName))
         End If
 
-        Return WorkspaceCID(newName)
+        Return WorkspaceCID(newName, scdName)
 
     End Function
 
