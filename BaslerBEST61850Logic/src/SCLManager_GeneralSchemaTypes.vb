@@ -416,6 +416,7 @@ Public Enum tSIUnitEnum
     '''<summary>
     '''power factor
     '''</summary>
+    <XmlEnum("cos(phi)")>
     cos_phi
 
     '''<summary>
