@@ -153,6 +153,7 @@ Public Class DataTags
     ''' operator.
     ''' </summary>
     Public Overloads Shared Operator =(ByVal datatags1 As DataTags, ByVal datatags2 As DataTags) As Boolean
+        If datatags1._dataTag <> datatags2._dataTag Then Return False
         If datatags1.DOName <> datatags2.DOName Then Return False
         If datatags1.DAName <> datatags2.DAName Then Return False
         If datatags1.LogicalNode <> datatags2.LogicalNode Then Return False
