@@ -81,6 +81,7 @@ Public Class TemplateNameView
             Dim promptFormat = "A User Template with the name '{0}' already exists in the template area.  Please select a new name."
             Dim prompt = String.Format(promptFormat, value)
             MessageBox.Show(prompt, "Template Name Already Exists", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
         End If
 
         _templateName = value
