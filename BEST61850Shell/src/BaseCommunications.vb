@@ -155,6 +155,7 @@ Friend Class BaseCommunications
     ''' <remarks></remarks>
     Public Function SetDeviceInfo(ByVal info As DeviceInfo) As Boolean Implements ICommunications.SetDeviceInfo
         _deviceInfo = info
+        Return True
     End Function
 
     Public Sub Connect() Implements ICommunications.Connect
