@@ -174,7 +174,7 @@ Friend Class CommServiceManager
             Dim request As New RequestParameters("Requesting Log In", deviceData, 10000, True)
             Dim args As RequestEventArgs = GetNewRequestArgs(request)
             Dim writeSaveArgs As New BaseBEProtocol.RequestSaveArgs(False, False, False, False)
-            success = _comm.Protocol.RequestEditKey(args, writeSaveArgs, False, True, Nothing)
+            success = _comm.Protocol.RequestEditKey(args, writeSaveArgs, False, True, Nothing) AndAlso args.Request.ResponseHadError = False
             HandleLoginErrorCodes(args, result, owner)
             Dim portAccessSuccess As Boolean = RequestPortAccess("*EMPTY*", True)
             success = success And portAccessSuccess
