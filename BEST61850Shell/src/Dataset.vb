@@ -355,7 +355,7 @@ Public Class Dataset
         Dim newRowForList As New DatasetDataDetails(cboLDeviceInst.SelectedItem.ToString, selLN, selDO, selDA, cboFC.SelectedItem.ToString)
 
         ' Only add data if it doesn't already exist.
-        If Not _datasetData Is Nothing AndAlso _datasetData.DatasetDataDetails.Contains(newRowForList) OrElse lstItemsToAdd.Items.Contains(newRowForList) Then
+        If lstItemsToAdd.Items.Contains(newRowForList) Then
             MessageBox.Show("The selected attribute currently exists in the dataset.", "BEST61850™", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             lstItemsToAdd.Items.Add(newRowForList)
