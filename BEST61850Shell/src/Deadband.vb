@@ -133,10 +133,11 @@ Public Class Deadband
             For Each item In _DeadbandInfo.Items
                 ' Retrieve the same deadband in the temporary objects
                 For Each dbInfo In _values
-                    ' Entries are paired by DOName and SDName only, so every original entry with
-                    ' that pair takes the edited value.
+                    ' Entries are paired by DOName, SDName and Inst, so each original entry takes
+                    ' the value of its own copy.
                     If item.DOName = dbInfo.DOName AndAlso
-                        item.SDName = dbInfo.SDName Then
+                        item.SDName = dbInfo.SDName AndAlso
+                        item.Inst = dbInfo.Inst Then
                         item.Val = dbInfo.Val
                     End If
                 Next
