@@ -38,8 +38,9 @@ Friend Class FileCompare
 
     Private Sub uiCompareList_FocusedNodeChanged(ByVal sender As Object, ByVal e As DevExpress.XtraTreeList.FocusedNodeChangedEventArgs) Handles uiCompareList.FocusedNodeChanged
         ' The text boxes show the full cell text of the focused row across the whole dialog width.
-        uiLeftTB.Text = uiCompareList.FocusedNode("Left").ToString()
-        uiRightTB.Text = uiCompareList.FocusedNode("Right").ToString()
+        ' With no focused row, for example when the filter hides every row, both boxes are cleared.
+        uiLeftTB.Text = If(uiCompareList.FocusedNode Is Nothing, "", Convert.ToString(uiCompareList.FocusedNode("Left")))
+        uiRightTB.Text = If(uiCompareList.FocusedNode Is Nothing, "", Convert.ToString(uiCompareList.FocusedNode("Right")))
 
     End Sub
 
