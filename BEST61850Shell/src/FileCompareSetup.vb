@@ -113,6 +113,7 @@ Public Class FileCompareSetup
                 End If
             End If
         End If
+        fd.Dispose()
     End Sub
 
     Private Sub uiSelectUnit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles uiLeftSelectUnit.Click, uiRightSelectUnit.Click
