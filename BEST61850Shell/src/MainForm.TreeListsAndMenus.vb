@@ -159,7 +159,7 @@ Partial Public Class MainForm
             'The + icon
             e.ImageIndex = 0
 
-            If e.DragArgs.Data.GetData(DataFormats.Text).ToString.StartsWith(String.Format("{0}SCDBaslerICDWorkspace:", _controller.DragGUID)) Then
+            If e.DragArgs.Data.GetDataPresent(DataFormats.Text) AndAlso e.DragArgs.Data.GetData(DataFormats.Text).ToString.StartsWith(String.Format("{0}SCDBaslerICDWorkspace:", _controller.DragGUID)) Then
                 e.ImageIndex = -1
             End If
 
