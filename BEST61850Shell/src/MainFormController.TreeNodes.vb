@@ -529,10 +529,10 @@ Partial Public Class MainFormController
                 relayModelName = copyNode.ParentNode.GetValue(0).ToString 'relay model name should be the parent name
             End If
 
-            ' A parent with Id 0 is taken as the Basler Templates root. Basler copies also
+            ' A root node with Id 0 is taken as the Basler Templates root. Basler copies also
             ' pass the node name and the template name and version; user copies pass only the
             ' file name.
-            If copyNode.ParentNode.Id = 0 Then
+            If copyNode.RootNode.Id = 0 Then
                 templatename = _sclManager.CopyCIDTemplateToWorkspace(TemplateType.Basler, templatename, temnodename, deviceTemplate.TemplateName, deviceTemplate.TemplateVersion)
             Else
                 templatename = _sclManager.CopyCIDTemplateToWorkspace(TemplateType.User, templatename)

@@ -109,6 +109,7 @@ namespace DevExpress.XtraTreeList.Nodes
         public bool HasChildren => Nodes.Count > 0;
         public TreeListNode FirstNode => Nodes.FirstNode;
         public int Level => ParentNode == null ? 0 : ParentNode.Level + 1;
+        public TreeListNode RootNode => ParentNode == null ? this : ParentNode.RootNode;
         public bool Focused => TreeList.FocusedNode == this;
         public bool Selected { get { return Focused; } set { if (value) TreeList.FocusedNode = this; } }
         public bool Expanded
