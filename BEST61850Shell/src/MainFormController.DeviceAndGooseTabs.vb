@@ -318,6 +318,8 @@ Partial Public Class MainFormController
                         success = False
                     End If
 
+                Else
+                    success = False
                 End If
 
                 Exit For ' This loop is primarily only used when renaming nodes and since this is a SCD name this loop should only occur on first iteration.
