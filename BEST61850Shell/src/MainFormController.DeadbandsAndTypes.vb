@@ -97,6 +97,7 @@ Partial Public Class MainFormController
         Dim data As DeadbandData = _LNwithDeadbands(key)
         deadbandForm.Initialize(Me, data, editable)
         deadbandForm.ShowDialog()
+        deadbandForm.Dispose()
     End Sub
 
     Public Sub ShowFileCompare()
