@@ -332,11 +332,11 @@ Partial Public Class MainFormController
                 GooseReportTemplateList = New List(Of TreeNodePosition)
 
                 For Each GooseReportItem As DevExpress.XtraTreeList.Nodes.TreeListNode In templateParent.Nodes
-                    GooseReportTemplateList.Add(New TreeNodePosition(GooseReportItem.GetDisplayText(0), _mainForm.uiTemplatesTreeList.GetNodeIndex(GooseReportItem), Nothing))
+                    GooseReportTemplateList.Add(New TreeNodePosition(GooseReportItem.GetDisplayText(0), _mainForm.uiWorkSpaceTreeList.GetNodeIndex(GooseReportItem), Nothing))
                 Next
             End If
 
-            _templateTreeNodesList.Add(New TreeNodePosition(templateParent.GetDisplayText(0), _mainForm.uiTemplatesTreeList.GetNodeIndex(templateParent), GooseReportTemplateList))
+            _templateTreeNodesList.Add(New TreeNodePosition(templateParent.GetDisplayText(0), _mainForm.uiWorkSpaceTreeList.GetNodeIndex(templateParent), GooseReportTemplateList))
         Next
 
         'Call SCLManager to save the workspace
