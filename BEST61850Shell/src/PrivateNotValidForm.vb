@@ -49,7 +49,7 @@ Public Class PrivateNotValidForm
     Private _scdName As String
     Private _cidsNeeded As List(Of String)
     ''' <summary>
-    ''' Keyed by the bare file name, not the full path; btnRemove_Click removes by Item.Display,
+    ''' Keyed by the full path, not the bare file name; btnRemove_Click removes by Item.Value,
     ''' which must stay equal to this key.
     ''' </summary>
     Private _cidsFound As Dictionary(Of String, CIDFoundData) 'fileName, cidList
@@ -122,19 +122,18 @@ Public Class PrivateNotValidForm
 
             If fileDlg.ShowDialog() = Windows.Forms.DialogResult.OK Then
                 For Each fileName In fileDlg.FileNames
-                    Dim scdFile = System.IO.Path.GetFileName(fileName)
                     cidNameList = _controller.SCLManager.GetCIDNamesFromFile(fileName)
                     Dim foundNeeded As Boolean = False
                     For Each neededCID In _cidsNeeded
                         ' The CIDFound check maps each needed CID to only the first file that
                         ' supplied it, so a later file with the same CID adds nothing.
                         If cidNameList.Contains(neededCID) AndAlso Not CIDFound(neededCID) Then
-                            If _cidsFound.ContainsKey(scdFile) Then
-                                _cidsFound.Item(scdFile).CIDList.Add(neededCID)
+                            If _cidsFound.ContainsKey(fileName) Then
+                                _cidsFound.Item(fileName).CIDList.Add(neededCID)
                             Else
                                 Dim newFoundData = New CIDFoundData(fileName)
                                 newFoundData.CIDList.Add(neededCID)
-                                _cidsFound.Add(scdFile, newFoundData)
+                                _cidsFound.Add(fileName, newFoundData)
                             End If
                             foundNeeded = True
                         End If
@@ -179,7 +178,7 @@ Public Class PrivateNotValidForm
             Dim selectedItem As Item = DirectCast(lstCIDToAdd.Items.Item(lstCIDToAdd.SelectedIndex), Item)
             ' Dropping the file sends all CIDs it supplied back to the needed list, which disables
             ' Continue again.
-            _cidsFound.Remove(selectedItem.Display)
+            _cidsFound.Remove(selectedItem.Value)
             lstCIDToAdd.Items.RemoveAt(lstCIDToAdd.SelectedIndex)
             UpdateNeededList()
         End If
