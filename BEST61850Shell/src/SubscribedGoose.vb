@@ -21,6 +21,7 @@ Public Class SubscribedGoose
     ''' availability test when the address is unchanged.
     ''' </summary>
     Private _originalInternalAddress As String
+    Private _originalGooseSubscribeData As GooseSubscribeData
     ''' <summary>
     ''' Set by SetFirstAvailableInternalAddress and used only in add mode.
     ''' </summary>
@@ -124,6 +125,7 @@ Public Class SubscribedGoose
         'store original internal address (if any)
         If _gooseSubscribeData IsNot Nothing Then
             _originalInternalAddress = _gooseSubscribeData.Destination.InternalAddress
+            _originalGooseSubscribeData = _gooseSubscribeData
             ' Clearing the saved subscription here is what switches the cascade methods from edit
             ' behaviour to add behaviour. While it is set, each populate step reselects the stored
             ' value. Once it is Nothing, later user changes pick index 0 or the precomputed
@@ -550,6 +552,7 @@ Public Class SubscribedGoose
                 End If
 
                 If Not _controller.AddGooseSubscribe(gooseSubscribeData) Then
+                    If _inEditMode Then _controller.AddGooseSubscribe(_originalGooseSubscribeData)
                     DialogResult = System.Windows.Forms.DialogResult.None
                 Else
                     DialogResult = System.Windows.Forms.DialogResult.OK
