@@ -123,12 +123,15 @@ Public Class CommMetrics
   End Property
   Public Property State As CommMetrics.CommState
     Set(ByVal value As CommMetrics.CommState)
+      Dim prev As CommMetrics.CommState
       SyncLock _syncCommStateChanged
         ' The old value must be saved before it is overwritten, or the previous state would
         ' equal the new one.
         _prevState = _commstate
         _commstate = value
+        prev = _prevState
       End SyncLock
+      RaiseEvent StateChanged(prev, value)
     End Set
     Get
       Return _commstate
