@@ -146,9 +146,9 @@ Friend Class CIDValidation
                                                         Return False
                                                     End If
 
-                                                    For Each cidLN As tLN In cidLD.LN
+                                                    For Each cidLN As tLN In If(cidLD.LN, New tLN() {})
                                                         Dim lnFound As Boolean = False
-                                                        For Each icdLN As tLN In icdLD.LN
+                                                        For Each icdLN As tLN In If(icdLD.LN, New tLN() {})
                                                             If cidLN.prefix = icdLN.prefix AndAlso
                                                                cidLN.lnClass = icdLN.lnClass AndAlso
                                                                cidLN.inst = icdLN.inst Then
@@ -460,6 +460,7 @@ Friend Class CIDValidation
                             Dim cidServer As tServer = TryCast(item, tServer)
                             If cidServer IsNot Nothing Then
                                 For Each cidLD As tLDevice In cidServer.LDevice
+                                    If cidLD.LN Is Nothing Then Continue For
                                     For Each LN As tLN In cidLD.LN
 
                                         If LN.Inputs IsNot Nothing AndAlso LN.Inputs.ExtRef IsNot Nothing AndAlso LN.Inputs.ExtRef.Count > 0 Then
@@ -531,6 +532,7 @@ Friend Class CIDValidation
                             Dim cidServer As tServer = TryCast(item, tServer)
                             If cidServer IsNot Nothing Then
                                 For Each cidLD As tLDevice In cidServer.LDevice
+                                    If cidLD.LN Is Nothing Then Continue For
                                     For Each LN As tLN In cidLD.LN
 
                                         If LN.Inputs IsNot Nothing AndAlso LN.Inputs.ExtRef IsNot Nothing Then
@@ -1544,6 +1546,7 @@ Friend Class CIDValidation
                     Dim cidServer As tServer = TryCast(item, tServer)
                     If cidServer IsNot Nothing Then
                         For Each cidLD As tLDevice In cidServer.LDevice
+                            If cidLD.LN Is Nothing Then Continue For
                             For Each LN As tLN In cidLD.LN
                                 If LN.Inputs IsNot Nothing AndAlso LN.Inputs.ExtRef IsNot Nothing Then
                                     ' Uniqueness is checked per LN. The list starts empty for each
@@ -1812,6 +1815,7 @@ Friend Class CIDValidation
                     Dim cidServer As tServer = TryCast(item, tServer)
                     If cidServer IsNot Nothing Then
                         For Each cidLD As tLDevice In cidServer.LDevice
+                            If cidLD.LN Is Nothing Then Continue For
                             For Each LN As tLN In cidLD.LN
                                 If LN.DOI IsNot Nothing Then
                                     For Each doiItem As tDOI In LN.DOI
