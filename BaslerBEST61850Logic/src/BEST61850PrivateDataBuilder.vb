@@ -352,6 +352,7 @@ Friend Class BEST61850PrivateDataBuilder
     Private Function GetSubNetworkAddress(ByVal scd As SCL, ByVal extRef As tExtRef, ByVal gsec As tGSEControl, Optional ByVal displayMessages As Boolean = True) As SCLManager.SubNetworkAddress
         Dim macAddress As New SCLManager.SubNetworkAddress
         For Each currentSubNetwork As tSubNetwork In scd.Communication.SubNetwork
+            If currentSubNetwork.ConnectedAP Is Nothing Then Continue For
             For Each currentConnectedAP As tConnectedAP In currentSubNetwork.ConnectedAP
                 If currentConnectedAP IsNot Nothing AndAlso currentConnectedAP.iedName = extRef.iedName Then
                     If currentConnectedAP.GSE IsNot Nothing Then

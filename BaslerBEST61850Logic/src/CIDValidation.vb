@@ -651,6 +651,7 @@ Friend Class CIDValidation
     Private Function ValidateGooseMacAddress(ByVal cid As SCL) As Boolean
 
         For Each subnet As tSubNetwork In cid.Communication.SubNetwork
+            If subnet.ConnectedAP Is Nothing Then Continue For
             For Each iedCommAp As tConnectedAP In subnet.ConnectedAP
 
                 If iedCommAp.GSE IsNot Nothing Then
@@ -683,6 +684,7 @@ Friend Class CIDValidation
     Private Function ValidateGooseMaxTime(ByVal cid As SCL, ByVal iedName As String) As Boolean
 
         For Each subnet As tSubNetwork In cid.Communication.SubNetwork
+            If subnet.ConnectedAP Is Nothing Then Continue For
             For Each iedCommAp As tConnectedAP In subnet.ConnectedAP
 
                 If iedName = iedCommAp.iedName Then

@@ -165,6 +165,7 @@ Partial Public Class SCLManager
         ' iedName equals the first IED's name is used.
         For Each subNetwork As tSubNetwork In cid.SCL.Communication.SubNetwork
             If subNetwork.type.ToLower = BASLER_SUBNETWORK_TYPE.ToLower Then
+                If subNetwork.ConnectedAP Is Nothing Then Continue For
                 For Each connectedAP As tConnectedAP In subNetwork.ConnectedAP
                     If connectedAP.iedName = cid.SCL.IED(0).name Then
 
@@ -342,6 +343,7 @@ Partial Public Class SCLManager
         Dim pass As Boolean = False
         For Each subNetwork As tSubNetwork In cid.SCL.Communication.SubNetwork
             If subNetwork.type.ToLower = BASLER_SUBNETWORK_TYPE.ToLower Then
+                If subNetwork.ConnectedAP Is Nothing Then Continue For
                 For Each connectedAP As tConnectedAP In subNetwork.ConnectedAP
                     If connectedAP.iedName = cid.SCL.IED(0).name Then
 

@@ -800,6 +800,7 @@ Partial Public Class SCLManager
 
         'remove the previously published goose in the Connected Access Point
         For Each sn As tSubNetwork In cid.SCL.Communication.SubNetwork
+            If sn.ConnectedAP Is Nothing Then Continue For
             For Each connectedAp As tConnectedAP In sn.ConnectedAP
                 Dim gseList As New List(Of tGSE)
                 For Each gse As tGSE In If(connectedAp.GSE, New tGSE() {})
