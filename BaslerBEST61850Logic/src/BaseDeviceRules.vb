@@ -287,9 +287,9 @@ Public MustInherit Class BaseDeviceRules
                                 If doi1.Items Is Nothing = False Then
                                     ' Look for it in the sdi list
                                     For z = 0 To doi1.Items.Count() - 1 ' Should only happen once.
-                                        ' When sdi is given, every non-Nothing item of the DOI
-                                        ' must be a tSDI. A tDAI here makes the CType throw.
-                                        If doi1.Items(z) Is Nothing = False AndAlso CType(doi1.Items(z), tSDI).name = sdi Then ' we have an sdi match
+                                        ' When sdi is given, only the tSDI items of the DOI are
+                                        ' compared; a tDAI beside them is skipped.
+                                        If TypeOf doi1.Items(z) Is tSDI AndAlso CType(doi1.Items(z), tSDI).name = sdi Then ' we have an sdi match
                                             alteredSDI = CType(doi1.Items(z), tSDI)
                                             found = True
                                             Exit For
