@@ -81,6 +81,11 @@ Public Class DatabaseTests
     Public Sub ValidatePassesAGeneratedCidAndReportsBrokenOnes()
         Dim scl As SCL = _mgr.GenerateTemplateSCL(Device, "BE1-11-T1***6**0*****", 5)
         scl.Communication.SubNetwork(0).ConnectedAP(0).GSE(0).Address(0).Value = "01-0C-CD-04-00-01"
+        ' Valid too: a subnetwork with no access points, and a BOOLEAN value written as "true".
+        scl.Communication.SubNetwork = {New tSubNetwork With {.name = "Spare", .type = "8-MMS"}}.Concat(scl.Communication.SubNetwork).ToArray()
+        Dim lphd = DirectCast(scl.IED(0).AccessPoint(0).Items(0), tServer).LDevice(0).LN.First(Function(ln) ln.lnClass = "LPHD")
+        Dim proxy As New tDOI With {.name = "Proxy", .Items = {New tDAI With {.name = "stVal", .Val = {New tVal With {.Value = "true"}}}}}
+        lphd.DOI = If(lphd.DOI, {}).Concat({proxy}).ToArray()
         Dim name As String = _mgr.SetWorkspaceCID(scl).Single().Name
         Assert.True(_mgr.Validate(False, name), String.Join(vbLf, _errors))
         Assert.Contains(_warnings, Function(message) message.Contains("01-0C-CD-04-00-01"))
@@ -108,7 +113,7 @@ Public Class DatabaseTests
     End Sub
 
     <Fact>
-    Public Sub UserTemplateSavedReadAndRemoved()
+    Public Sub UserTemplateSavedReadRenamedAndRemoved()
         Dim name As String = _mgr.CopyCIDTemplateToWorkspace(SCLManager.TemplateType.Basler, "REL", Device, MotorStyle, 5)
         Assert.True(_mgr.SaveCIDTemplate(name, "MyRelay", True, False, Nothing), String.Join(vbLf, _errors))
         Assert.Contains(_mgr.GetAllTemplates(), Function(node) node.DisplayName = "MyRelay" AndAlso node.IsBaslerNode)
@@ -116,9 +121,10 @@ Public Class DatabaseTests
         Assert.Equal("MyRelay", template.IEDProperties.IEDName)
         Assert.Contains("P40QPDUP1", template.LogicalNodes.Select(Function(ln) ln.Prefix & ln.LogicalNodeClass & ln.Instance))
 
-        Assert.True(_mgr.RemoveCID("MyRelay", Nothing, SCLManager.IEDType.Template))
-        Assert.Null(_mgr.TemplateCID(SCLManager.TemplateType.User, "MyRelay"))
-        Assert.False(_mgr.RemoveCID("MyRelay", Nothing, SCLManager.IEDType.Template))
+        Assert.True(_mgr.RenameCID("MyRelay", Nothing, "MyRelay2", SCLManager.IEDType.Template), String.Join(vbLf, _errors))
+        Assert.True(_mgr.RemoveCID("MyRelay2", Nothing, SCLManager.IEDType.Template))
+        Assert.Null(_mgr.TemplateCID(SCLManager.TemplateType.User, "MyRelay2"))
+        Assert.False(_mgr.RemoveCID("MyRelay2", Nothing, SCLManager.IEDType.Template))
     End Sub
 
 End Class
