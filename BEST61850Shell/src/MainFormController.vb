@@ -319,28 +319,28 @@ Partial Public Class MainFormController
     ''' <returns>True if successful; False otherwise</returns>
     ''' <remarks></remarks>
     Private Function SaveWorkspace(ByVal filename As String) As Boolean
-        Dim _templateTreeNodesList As New List(Of TreeNodePosition)
+        Dim workspaceNodePositions As New List(Of TreeNodePosition)
         ' Records each child of the last root node by display text and index. Each record also
         ' holds one level of that child's children, or Nothing when it has none. Deeper levels
         ' are not recorded.
-        For Each templateParent As DevExpress.XtraTreeList.Nodes.TreeListNode In _mainForm.uiWorkSpaceTreeList.Nodes.LastNode.Nodes
+        For Each workspaceNode As DevExpress.XtraTreeList.Nodes.TreeListNode In _mainForm.uiWorkSpaceTreeList.Nodes.LastNode.Nodes
 
-            'Check if this is a GOOSE or REPORT and if its children are expanded
-            Dim GooseReportTemplateList As List(Of TreeNodePosition) = Nothing
+            ' An SCD node also records the positions of its CIDs.
+            Dim cidPositions As List(Of TreeNodePosition) = Nothing
 
-            If templateParent.Nodes.Count > 0 Then
-                GooseReportTemplateList = New List(Of TreeNodePosition)
+            If workspaceNode.Nodes.Count > 0 Then
+                cidPositions = New List(Of TreeNodePosition)
 
-                For Each GooseReportItem As DevExpress.XtraTreeList.Nodes.TreeListNode In templateParent.Nodes
-                    GooseReportTemplateList.Add(New TreeNodePosition(GooseReportItem.GetDisplayText(0), _mainForm.uiWorkSpaceTreeList.GetNodeIndex(GooseReportItem), Nothing))
+                For Each cidNode As DevExpress.XtraTreeList.Nodes.TreeListNode In workspaceNode.Nodes
+                    cidPositions.Add(New TreeNodePosition(cidNode.GetDisplayText(0), _mainForm.uiWorkSpaceTreeList.GetNodeIndex(cidNode), Nothing))
                 Next
             End If
 
-            _templateTreeNodesList.Add(New TreeNodePosition(templateParent.GetDisplayText(0), _mainForm.uiWorkSpaceTreeList.GetNodeIndex(templateParent), GooseReportTemplateList))
+            workspaceNodePositions.Add(New TreeNodePosition(workspaceNode.GetDisplayText(0), _mainForm.uiWorkSpaceTreeList.GetNodeIndex(workspaceNode), cidPositions))
         Next
 
         'Call SCLManager to save the workspace
-        If _sclManager.SaveWorkspace(filename, _templateTreeNodesList) Then
+        If _sclManager.SaveWorkspace(filename, workspaceNodePositions) Then
             'If No errors or cancellations occur
             _currentWorkspaceFilename = filename
             WorkspaceChanged = False
