@@ -106,11 +106,11 @@ Friend Class CommServiceManager
 
         Try
             If IsCommsOpen() = True Then
-                Dim wwaitView As WaitView = New WaitView(owner)
+                Dim waitView As WaitView = New WaitView(owner)
                 Dim args As RequestEventArgs = GetNewRequestArgs()
                 ' Both the protocol's return value and an error-free response are required. Closed
                 ' comms return False without attempting a transfer.
-                If _comm.Protocol.SendFile(args, key, buffer, False, _maxTxLimit, "*EMPTY*", "*EMPTY*", wwaitView, owner, False, False) = True AndAlso args.Request.ResponseHadError = False Then
+                If _comm.Protocol.SendFile(args, key, buffer, False, _maxTxLimit, "*EMPTY*", "*EMPTY*", waitView, owner, False, False) = True AndAlso args.Request.ResponseHadError = False Then
                     returnValue = True
                 End If
             End If

@@ -340,7 +340,7 @@ Friend Class FileCompare
     Private Sub AddAndCompareGOOSESubscribe(ByVal node As DevExpress.XtraTreeList.Nodes.TreeListNode, ByVal LeftData As Basler.BEST61850.Logic.GooseSubscribeData, ByVal rightData As Basler.BEST61850.Logic.GooseSubscribeData)
 
         ' The headings are blanked for a missing side so that only the present side shows them.
-        Dim lefTitle As String = "Subscription"
+        Dim leftTitle As String = "Subscription"
         Dim leftAddress As String = "Mapped To"
         Dim leftSource As String = "Source"
 
@@ -349,7 +349,7 @@ Friend Class FileCompare
         Dim rightSource As String = "Source"
 
         If LeftData Is Nothing Then
-            lefTitle = ""
+            leftTitle = ""
             leftAddress = ""
             leftSource = ""
             LeftData = New Basler.BEST61850.Logic.GooseSubscribeData(New Basler.BEST61850.Logic.SubscribeSource("", "", "", "", New Basler.BEST61850.Logic.DataTags("")), New Basler.BEST61850.Logic.SubscribeDestination("", "", ""))
@@ -364,7 +364,7 @@ Friend Class FileCompare
         'this is broken into two groups, Source and Destination
         'first a nodefor source & dest
         'then child nodes for subheadings
-        node = node.Nodes.Add(New Object() {lefTitle, EqualSign, rightTitle})
+        node = node.Nodes.Add(New Object() {leftTitle, EqualSign, rightTitle})
 
         Dim sourceNode As DevExpress.XtraTreeList.Nodes.TreeListNode = node.Nodes.Add(New Object() {leftSource, EqualSign, rightSource})
         AddAndCompareNode(sourceNode, LeftData.Source.IEDName, rightData.Source.IEDName, "IED Name")

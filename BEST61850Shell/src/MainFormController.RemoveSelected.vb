@@ -48,7 +48,7 @@ Partial Public Class MainFormController
         ' at the same index. The read results are taken by position further down (0 IP, 1 subnet,
         ' 2 gateway, 3 DHCP), so this order has to stay as it is.
         Dim parameterKeys As New List(Of String)
-        Dim paramueterTypes As New List(Of Basler.Utilities.DeviceDataType)
+        Dim parameterTypes As New List(Of Basler.Utilities.DeviceDataType)
         Dim differences As New StringBuilder
         Dim updatedValues As New List(Of String)
         Dim continueWithUpload = True
@@ -58,12 +58,12 @@ Partial Public Class MainFormController
         parameterKeys.Add(_sclManager.GetDeviceKey("Subnet", cidName, scdName))
         parameterKeys.Add(_sclManager.GetDeviceKey("Gateway", cidName, scdName))
         parameterKeys.Add(_sclManager.GetDeviceKey("Use DHCP", cidName, scdName))
-        paramueterTypes.Add(DeviceDataType.IpAddress)
-        paramueterTypes.Add(DeviceDataType.IpAddress)
-        paramueterTypes.Add(DeviceDataType.IpAddress)
-        paramueterTypes.Add(DeviceDataType.UNSIGNED8)
+        parameterTypes.Add(DeviceDataType.IpAddress)
+        parameterTypes.Add(DeviceDataType.IpAddress)
+        parameterTypes.Add(DeviceDataType.IpAddress)
+        parameterTypes.Add(DeviceDataType.UNSIGNED8)
 
-        Dim networkSettings = _commManager.ReadDataFromDevice(parameterKeys, "Download Network Settings", paramueterTypes)
+        Dim networkSettings = _commManager.ReadDataFromDevice(parameterKeys, "Download Network Settings", parameterTypes)
         ' A failed read returns Nothing. In that case the comparison is skipped and the upload is
         ' stopped.
         If networkSettings IsNot Nothing Then
@@ -83,14 +83,14 @@ Partial Public Class MainFormController
             ' Compare current device settings with new CID network settings.
             ' Build the list of parameter values being set if they do not match.
             parameterKeys.Clear()
-            paramueterTypes.Clear()
+            parameterTypes.Clear()
             ' The lists are cleared and reused for the write. Only settings that differ are added,
             ' each with its key, type and value at the same index. The write order (IP, gateway,
             ' subnet, DHCP) does not need to match the read order.
             If currentIpAddress <> newDeviceSettings.IEDProperties.IPAddress Then
                 differences.AppendLine("IP Address")
                 parameterKeys.Add(_sclManager.GetDeviceKey("Ip Address", cidName, scdName))
-                paramueterTypes.Add(DeviceDataType.IpAddress)
+                parameterTypes.Add(DeviceDataType.IpAddress)
                 Dim formattedVal As String = ""
                 successfullySet = successfullySet And FormatIPtoDeviceAddress(newDeviceSettings.IEDProperties.IPAddress, formattedVal)
                 updatedValues.Add(formattedVal)
@@ -98,7 +98,7 @@ Partial Public Class MainFormController
             If currentGateway <> newDeviceSettings.IEDProperties.Gateway Then
                 differences.AppendLine("Gateway Address")
                 parameterKeys.Add(_sclManager.GetDeviceKey("Gateway", cidName, scdName))
-                paramueterTypes.Add(DeviceDataType.IpAddress)
+                parameterTypes.Add(DeviceDataType.IpAddress)
                 Dim formattedVal As String = ""
                 successfullySet = successfullySet And FormatIPtoDeviceAddress(newDeviceSettings.IEDProperties.Gateway, formattedVal)
                 updatedValues.Add(formattedVal)
@@ -106,7 +106,7 @@ Partial Public Class MainFormController
             If currentSubnet <> newDeviceSettings.IEDProperties.Subnet Then
                 differences.AppendLine("Subnet Address")
                 parameterKeys.Add(_sclManager.GetDeviceKey("Subnet", cidName, scdName))
-                paramueterTypes.Add(DeviceDataType.IpAddress)
+                parameterTypes.Add(DeviceDataType.IpAddress)
                 Dim formattedVal As String = ""
                 successfullySet = successfullySet And FormatIPtoDeviceAddress(newDeviceSettings.IEDProperties.Subnet, formattedVal)
                 updatedValues.Add(formattedVal)
@@ -116,7 +116,7 @@ Partial Public Class MainFormController
             If currentUseDHCP Then
                 differences.AppendLine("Use DHCP")
                 parameterKeys.Add(_sclManager.GetDeviceKey("Use DHCP", cidName, scdName))
-                paramueterTypes.Add(DeviceDataType.IpAddress)
+                parameterTypes.Add(DeviceDataType.IpAddress)
                 updatedValues.Add("0")
             End If
 
@@ -140,7 +140,7 @@ Partial Public Class MainFormController
                     If response = DialogResult.Yes Then
                         Dim deviceRules = DeviceRulesFactory.GetDeviceRules(_connectDeviceName)
                         If _commManager.CheckAccessLevel(ISecurity.AccessLevels.AdministratorAccess, deviceRules.EnforceAllCaps(_connectedDeviceCC)) Then
-                            If Not _commManager.SendDataToDevice(parameterKeys, updatedValues, "Update Network Settings", paramueterTypes) Then
+                            If Not _commManager.SendDataToDevice(parameterKeys, updatedValues, "Update Network Settings", parameterTypes) Then
                                 HandleError("Failed to set device network settings.")
                             End If
                         End If

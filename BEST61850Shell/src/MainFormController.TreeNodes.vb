@@ -507,7 +507,7 @@ Partial Public Class MainFormController
             ' Column 4 is HasMultipleTemplates. For such a file the device template is looked
             ' up by the node name, and its cidName becomes the file to copy.
             Dim isMultipleTemplate As Boolean = CBool(copyNode.Item(4))
-            Dim temnodename As String = copyNode.GetValue(0).ToString
+            Dim templateNodeName As String = copyNode.GetValue(0).ToString
             Dim deviceTemplate As New TemplateData 'template cid's can hold multiple templates within them, so they needs to be references as a cid:template
             Dim templatename As String = Nothing
 
@@ -533,7 +533,7 @@ Partial Public Class MainFormController
             ' pass the node name and the template name and version; user copies pass only the
             ' file name.
             If copyNode.RootNode.Id = 0 Then
-                templatename = _sclManager.CopyCIDTemplateToWorkspace(TemplateType.Basler, templatename, temnodename, deviceTemplate.TemplateName, deviceTemplate.TemplateVersion)
+                templatename = _sclManager.CopyCIDTemplateToWorkspace(TemplateType.Basler, templatename, templateNodeName, deviceTemplate.TemplateName, deviceTemplate.TemplateVersion)
             Else
                 templatename = _sclManager.CopyCIDTemplateToWorkspace(TemplateType.User, templatename)
             End If

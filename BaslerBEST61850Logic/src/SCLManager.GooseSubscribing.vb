@@ -847,13 +847,13 @@ Partial Public Class SCLManager
                                 For Each ld As tLDevice In server.LDevice
                                     If ld.inst.ToLower = SCLManager.BASLER_LDEVICE_INST.ToLower Then
                                         'grab the goose for the ld
-                                        Dim gseList2 As New List(Of tGSEControl)
+                                        Dim gseControlList As New List(Of tGSEControl)
                                         If ld.LN0.GSEControl IsNot Nothing Then
                                             For Each goose As tGSEControl In ld.LN0.GSEControl
                                                 If goose.name = goosePublishName Then
                                                     removeStatus = True
                                                 Else
-                                                    gseList2.Add(goose)
+                                                    gseControlList.Add(goose)
                                                 End If
                                             Next
                                         End If
@@ -861,10 +861,10 @@ Partial Public Class SCLManager
                                         If removeStatus Then
                                             ' The same rule as for GSE applies here: when no
                                             ' control blocks remain, GSEControl becomes Nothing.
-                                            If gseList2.Count = 0 Then
+                                            If gseControlList.Count = 0 Then
                                                 ld.LN0.GSEControl = Nothing
                                             Else
-                                                ld.LN0.GSEControl = gseList2.ToArray()
+                                                ld.LN0.GSEControl = gseControlList.ToArray()
                                             End If
                                         End If
 

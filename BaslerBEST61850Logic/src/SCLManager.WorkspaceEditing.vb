@@ -673,14 +673,14 @@ Partial Public Class SCLManager
                 ' The template and version are read from the controller after
                 ' ShowSelectionView returns. The CID name is taken from the rules engine for
                 ' the selected template.
-                Dim tempTemp As New TemplateData
-                tempTemp.TemplateName = controller.SelectedTemplate
-                tempTemp.TemplateVersion = controller.SelectedTemplateVersion
+                Dim selectedTemplate As New TemplateData
+                selectedTemplate.TemplateName = controller.SelectedTemplate
+                selectedTemplate.TemplateVersion = controller.SelectedTemplateVersion
 
-                tempTemp.cidName = rulesEngine.GetIEDName(tempTemp.TemplateName)
+                selectedTemplate.cidName = rulesEngine.GetIEDName(selectedTemplate.TemplateName)
 
                 'Use templateName, templateVersion, and deviceName to generate a new CID.
-                Return tempTemp
+                Return selectedTemplate
 
             End Using
         End If
