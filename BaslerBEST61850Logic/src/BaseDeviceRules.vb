@@ -495,7 +495,7 @@ Public MustInherit Class BaseDeviceRules
                 ' if the existing list is already sorted by lnType.
                 For lnIndex = 0 To server.LDevice(0).LN.Count() - 1
                     ' Find where the current LN ought to be
-                    If lnIndex < server.LDevice(0).LN.Count AndAlso server.LDevice(0).LN(lnIndex).lnType.ToUpper() > sourceServer.LDevice(0).LN(sourceLNId).lnType.ToUpper() Then
+                    If server.LDevice(0).LN(lnIndex).lnType.ToUpper() > sourceServer.LDevice(0).LN(sourceLNId).lnType.ToUpper() Then
                         Exit For
                     End If
                 Next
