@@ -347,6 +347,8 @@ Public Class Comm
                 If state <> SecurityState.Secure Then
                     If cert Is Nothing Then
                         Windows.Forms.MessageBox.Show("Secure Connection Failed")
+                        acceptConnection = False
+                        Disconnect()
                         Return
                     End If
                     Dim bCert As Org.BouncyCastle.X509.X509Certificate = Org.BouncyCastle.Security.DotNetUtilities.FromX509Certificate(cert)
