@@ -821,8 +821,11 @@ Public Class Comm
                                     Exit While
                                 Catch ex As CommunicationErrorException
                                     Dim cancelEventsArgs As CancelEventArgs
-                                    If ex.ErrorCode = 6 Then
+                                    If ex.ErrorCode = 6 AndAlso errCount < 4 Then
                                         ' Access denied: ask for access and retry unless cancelled.
+                                        ' Retries count with the others; the last denial is
+                                        ' reported as an error below.
+                                        errCount += 1
                                         cancelEventsArgs = New CancelEventArgs()
                                         RaiseEvent AccessRequested(cancelEventsArgs)
                                         If cancelEventsArgs.Cancel Then
