@@ -676,11 +676,14 @@ Public Class BE1_11DeviceRules
         Dim start As Integer = 0
         Dim wrongOrder As Boolean = False
         Dim newDO As tDO = Nothing
+        Dim movesAtStart As Integer = 0
 
         ' The DOs must run Mod, Beh, Health, NamPlt, FltZ, FltDiskm, FltLoop at indexes 0 to 6. A
         ' misplaced DO is moved to the end and the scan resumes at the same index. Example: Mod,
         ' Beh, Health, NamPlt, FltLoop, FltZ, FltDiskm moves FltLoop to the end on the first pass,
-        ' and the next pass from index 4 verifies the order. Indexes above 6 are not checked.
+        ' and the next pass from index 4 verifies the order. Indexes above 6 are not checked. Once
+        ' every DO from an index on has been moved without the expected one turning up, it is
+        ' missing and this throws.
         Do Until verified = True
             verified = True
             For i As Integer = start To node.DO.Count - 1
@@ -703,10 +706,14 @@ Public Class BE1_11DeviceRules
 
                 If wrongOrder Then
                     wrongOrder = False
+                    movesAtStart = If(i = start, movesAtStart + 1, 1)
                     If i - 1 = -1 Then
                         start = 0
                     Else
                         start = i
+                    End If
+                    If movesAtStart > node.DO.Count - i Then
+                        Throw New Exception("RFLO_0 LNodeType does not contain the expected DO's.")
                     End If
                     newDO = node.DO(i).Clone()
                     node.DO.RemoveAt(i)
