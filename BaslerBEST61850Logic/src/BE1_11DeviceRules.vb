@@ -472,7 +472,7 @@ Public Class BE1_11DeviceRules
             CheckForDA(nameplateDOType, "swRev", "VisString255", tFCEnum.DC)
             CheckForDA(nameplateDOType, "d", "VisString255", tFCEnum.DC)
             CheckForDA(nameplateDOType, "configRev", "VisString255", tFCEnum.DC)
-            CheckForDA(nameplateDOType, "ldNs", "VisString255", tFCEnum.DC)
+            CheckForDA(nameplateDOType, "ldNs", "VisString255", tFCEnum.EX)
         End If
     End Sub
 

@@ -98,6 +98,35 @@ Public Class DatabaseTests
         Assert.Contains(_errors, Function(message) message.Contains("Dataset count (13)"))
     End Sub
 
+    Private Function WorkspaceCidOfConfigurationVersion(ccVersion As String, change As Action(Of SCL)) As String
+        Dim scl As SCL = _mgr.GenerateTemplateSCL(Device, MotorStyle, 5)
+        Dim builder As New BEST61850PrivateDataBuilder()
+        Dim privateData = builder.GetBEST61850PrivateData(scl.IED(0))
+        privateData.BEST61850Data.BEST61850CCVersion = ccVersion
+        scl.IED(0).Private(0) = builder.ConvertBEST61850PrivateDataToTPrivate(privateData)
+        change(scl)
+        Return _mgr.SetWorkspaceCID(scl).Single().Name
+    End Function
+
+    ''' <summary>
+    ''' Validation upgrades a CID of an older configuration version: version 1 keeps the nameplate's
+    ''' ldNs an EX attribute, and an RFLO_0 whose FltLoop was replaced by another DO is refused.
+    ''' </summary>
+    <Fact>
+    Public Sub AnOldConfigurationVersionIsUpgradedOnValidationAndABrokenOneRefused()
+        Dim name As String = WorkspaceCidOfConfigurationVersion("VER=01", Sub(scl) Return)
+        Assert.True(_mgr.Validate(False, name), String.Join(vbLf, _errors))
+        Dim exported = XDocument.Parse(_mgr.ExportCID(name, Nothing, SCLManager.IEDType.Workspace, SCLManager.TemplateType.User).OuterXml)
+        Dim ldNs = exported.Descendants().Single(Function(e) e.Name.LocalName = "DA" AndAlso e.Parent.Attribute("id")?.Value = "LPL_LN0_NamPlt" AndAlso e.Attribute("name").Value = "ldNs")
+        Assert.Equal("EX", ldNs.Attribute("fc").Value)
+
+        Dim broken As String = WorkspaceCidOfConfigurationVersion("VER=02", Sub(scl) scl.DataTypeTemplates.LNodeType.Single(Function(t) t.id = "RFLO_0").DO.Last().name = "FltOther")
+        Dim validation As Task(Of Boolean) = Task.Run(Function() _mgr.Validate(False, broken))
+        Assert.True(validation.Wait(60000), "validation hangs")
+        Assert.False(validation.Result)
+        Assert.Contains(_errors, Function(message) message.Contains("to the latest version"))
+    End Sub
+
     <Fact>
     Public Sub SubscribedDatasetOffersItsBooleanMembersAndLeavesStructuredOnesOut()
         Dim name As String = _mgr.CopyCIDTemplateToWorkspace(SCLManager.TemplateType.Basler, "REL", Device, MotorStyle, 5)
