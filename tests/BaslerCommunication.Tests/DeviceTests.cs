@@ -32,6 +32,13 @@ public class DeviceTests : IDisposable
         conn.Write(1001, "2102", BEType.UINT32);
         Assert.Equal("2102", conn.Read(1001, BEType.UINT32));
         Assert.Equal(new byte[] { 0, 0, 8, 54 }, sim.Store[1001]);
+
+        // A completion callback may end its own read.
+        string[] ended = null;
+        var done = new System.Threading.ManualResetEvent(false);
+        conn.ReadAsyncBegin(new uint[] { 1001 }, r => { ended = conn.ReadAsyncEnd(r, new[] { BEType.UINT32 }); done.Set(); });
+        Assert.True(done.WaitOne(10000), "the callback's ReadAsyncEnd hangs");
+        Assert.Equal(new[] { "2102" }, ended);
     }
 
     [Fact]

@@ -153,13 +153,12 @@ namespace Basler.Communication.BinaryProtocol
             }
             finally
             {
-                // IsCompleted is set and the callback runs before the wait handle is signalled, so
-                // code blocked in an End method resumes only after the callback returns. A
-                // callback that calls an End method on the same result therefore waits forever.
+                // The wait handle is signalled before the callback runs, so a callback may call
+                // an End method on the same result.
                 ret.IsCompleted = true;
+                ((EventWaitHandle)ret.AsyncWaitHandle).Set();
                 if (ret.CallBack != null)
                     ret.CallBack(ret);
-                ((EventWaitHandle)ret.AsyncWaitHandle).Set();
             }
         }
 
@@ -311,9 +310,9 @@ namespace Basler.Communication.BinaryProtocol
             finally
             {
                 ret.IsCompleted = true;
+                ((EventWaitHandle)ret.AsyncWaitHandle).Set();
                 if (ret.CallBack != null)
                     ret.CallBack(ret);
-                ((EventWaitHandle)ret.AsyncWaitHandle).Set();
             }
         }
 
