@@ -158,9 +158,9 @@ Friend Class WorkspaceDB
 					End Using
 				End If
 
-				' In version 1 a row whose XML is not SCL is left out, together with any
-				' sub-nodes already read for it.
-				If _workSpaceVersion = 1 Then
+				' In version 1 a loose CID takes its name from its XML and is left out when that
+				' is not SCL. An SCD row has no XML and keeps its Name, as GetSCDs reads it.
+				If _workSpaceVersion = 1 AndAlso subNodes Is Nothing Then
 					Using memStream As MemoryStream = Generic.GetXMLFromDataReader(dr, "XML")
 						Dim scl As SCL = TryCast(_sclSerializer.Deserialize(memStream), SCL)
 						If (scl IsNot Nothing) Then

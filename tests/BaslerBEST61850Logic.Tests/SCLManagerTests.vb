@@ -96,6 +96,14 @@ Public Class SCLManagerTests
             Assert.Equal(before(key), Canonical(Export(reopened, parts(0), If(parts(1) = "", Nothing, parts(1))).Root))
         Next
         Assert.Contains("ExtRef", before("REL2|Station"))
+
+        ' A file without version information is read as version 1, SCD included.
+        Using conn As New System.Data.SqlServerCe.SqlCeConnection("Data Source = " & wsFile), cmd As New System.Data.SqlServerCe.SqlCeCommand("DROP TABLE VersionInfo", conn)
+            conn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Assert.Equal({"REL2", "Station", "REL1"}, NewManager().OpenWorkspace(wsFile).Select(Function(n) n.DisplayName))
+        Assert.Empty(_errors)
     End Sub
 
     <Fact>
