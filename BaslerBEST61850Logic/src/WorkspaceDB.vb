@@ -83,7 +83,8 @@ Friend Class WorkspaceDB
 		Using drSCD As SqlCeDataReader = ExecuteReader("SELECT * FROM SCD")
 			While drSCD.Read()
 				Dim cids As CIDs = New CIDs()
-				Using drCID As SqlCeDataReader = ExecuteReader(String.Format("SELECT * FROM CID WHERE SCDID = '{0}'", drSCD("ID").ToString()))
+				' Its own command, because _cmd backs the outer reader that is still being read.
+				Using cmd As New SqlCeCommand(String.Format("SELECT * FROM CID WHERE SCDID = '{0}'", drSCD("ID").ToString()), _conn), drCID As SqlCeDataReader = cmd.ExecuteReader()
 					While drCID.Read()
 						Using memStream As MemoryStream = Generic.GetXMLFromDataReader(drCID, "XML")
 							' Rows that deserialize to something other than SCL are skipped
@@ -279,7 +280,8 @@ Friend Class WorkspaceDB
 			Else
 				affectedRows = ExecuteNonQuery(String.Format("UPDATE SCD SET TreePosition = {0} WHERE Name = '{1}'", nodePosition.TreePosition, Generic.FixString(nodePosition.DisplayName)))
 				If affectedRows = 1 Then
-					Using dr As SqlCeDataReader = ExecuteReader(String.Format("SELECT ID FROM SCD WHERE Name = '{0}'", Generic.FixString(nodePosition.DisplayName)))
+					' Its own command, because _cmd runs the updates while this reader is open.
+					Using cmd As New SqlCeCommand(String.Format("SELECT ID FROM SCD WHERE Name = '{0}'", Generic.FixString(nodePosition.DisplayName)), _conn), dr As SqlCeDataReader = cmd.ExecuteReader()
 						If dr.Read Then
 							For Each scdNodePosition As TreeNodePosition In nodePosition.SubNodes
 								affectedRows = ExecuteNonQuery(String.Format("UPDATE CID SET TreePosition = {0} WHERE Name = '{1}' AND SCDID = '{2}'", scdNodePosition.TreePosition, Generic.FixString(scdNodePosition.DisplayName), dr("ID").ToString()))
