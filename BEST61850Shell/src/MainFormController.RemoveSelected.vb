@@ -116,7 +116,7 @@ Partial Public Class MainFormController
             If currentUseDHCP Then
                 differences.AppendLine("Use DHCP")
                 parameterKeys.Add(_sclManager.GetDeviceKey("Use DHCP", cidName, scdName))
-                parameterTypes.Add(DeviceDataType.IpAddress)
+                parameterTypes.Add(DeviceDataType.UNSIGNED8)
                 updatedValues.Add("0")
             End If
 

@@ -81,6 +81,13 @@ Public Class UploadDownloadTests
         End If
     End Sub
 
+    Private Sub DeviceKey(f As Action(Of Basler.Communication.BinaryProtocol.ExtendedBinaryProtocolConnection))
+        Dim device As New Basler.Communication.BinaryProtocol.ExtendedBinaryProtocolConnection()
+        device.Connect(IPAddress.Loopback, _port)
+        f(device)
+        device.Disconnect()
+    End Sub
+
     ' Clicks the menu item that shows item, as the user does.
     Private Shared Sub Click(item As DevExpress.XtraBars.BarItem)
         Dim views = GetType(DevExpress.XtraBars.BarItem).GetField("Views", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(item)
@@ -101,6 +108,9 @@ Public Class UploadDownloadTests
     <Fact>
     Public Sub UploadsAWorkspaceCidAndDownloadsItBack()
         StartDevice("BE1-11")
+        ' The device has DHCP on, which the upload offers to turn off.
+        DeviceKey(Sub(device) device.Write(1014, "1", Basler.Communication.BinaryProtocol.BEType.UINT8))
+        _answers("Network Settings Are Different") = DialogResult.Yes
         _answers("Restart Device") = DialogResult.No
         _answers("Workspace Changed") = DialogResult.No
         Dim cidName As String = Nothing, downloaded As String = Nothing
@@ -115,8 +125,9 @@ Public Class UploadDownloadTests
                                                          form.Close()
                                                      End Sub))
         Assert.Contains(String.Format("<IED name=""{0}""", cidName), File.ReadAllText(_cidFile))
-        Assert.Equal({"BE1-11 BEST61850™ Template Selection", "Device Connection", "Login", "Successful", "Restart Device", "Device Connection", "Workspace Changed"}, _seen)
+        Assert.Equal({"BE1-11 BEST61850™ Template Selection", "Device Connection", "Network Settings Are Different", "Login", "Successful", "Restart Device", "Device Connection", "Workspace Changed"}, _seen)
         Assert.Equal(cidName, downloaded)
+        DeviceKey(Sub(device) Assert.Equal({CByte(0)}, device.ReadBytes(1014)))
     End Sub
 
     <Fact>
