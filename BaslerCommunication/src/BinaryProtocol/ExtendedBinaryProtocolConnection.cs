@@ -358,10 +358,9 @@ namespace Basler.Communication.BinaryProtocol
             }
             catch (Exception ex)
             {
-                // Unlike the Ethernet and serial overloads, a USB connect failure is logged and
-                // swallowed, so a caller sees no exception and must check the connection some
-                // other way.
+                // A USB connect failure is logged and passed on to the caller.
                 log.Error(ex);
+                throw;
             }
         }
 
