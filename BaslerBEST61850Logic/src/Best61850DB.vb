@@ -437,7 +437,8 @@ Public Class Best61850DB
 
                     Dim cmdStr As String = String.Format("SELECT * FROM TemplateICD WHERE [Name] = '{0}'", FixString(name))
                     If scdName IsNot Nothing Then
-                        cmdStr = String.Format("SELECT TemplateCID.* FROM TemplateICD WHERE TemplateICD.Name = '{0}'", FixString(name), FixString(scdName))
+                        ' Bundled templates belong to no group, so the name alone finds the row.
+                        cmdStr = String.Format("SELECT TemplateICD.* FROM TemplateICD WHERE TemplateICD.Name = '{0}'", FixString(name))
                     End If
                     cmd.CommandText = cmdStr
 
