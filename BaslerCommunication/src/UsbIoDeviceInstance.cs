@@ -580,6 +580,10 @@ namespace Basler.Communication
 
         public void Dispose()
         {
+            // Transfers are stopped and the device closed before the COM object is let go.
+            _device?.StopReading();
+            _device?.StopWriting();
+            _device?.CloseDevice();
             _device = null;
         }
     }
