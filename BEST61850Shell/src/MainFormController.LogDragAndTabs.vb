@@ -318,9 +318,16 @@ Partial Public Class MainFormController
 
     ' 1) Append new node with dragged node's data
     Dim newNode As TreeListNode = treeL.AppendNode("Temp", _currentDraggingNode.ParentNode)
-    ' Only column values are copied to the new node.
+    ' Only column values are copied to the new node, and to a copy of each child (the CIDs of
+    ' an SCD header).
     For i As Integer = 0 To treeL.Columns.Count - 1
       newNode.SetValue(i, _currentDraggingNode.GetValue(i))
+    Next
+    For Each child As TreeListNode In _currentDraggingNode.Nodes
+      Dim newChild As TreeListNode = treeL.AppendNode("Temp", newNode)
+      For i As Integer = 0 To treeL.Columns.Count - 1
+        newChild.SetValue(i, child.GetValue(i))
+      Next
     Next
 
     ' 2) Delete old node

@@ -182,6 +182,28 @@ Public Class WorkspaceJobTests
                          Assert.True(controller.SaveWorkspace(True))
                          controller.OpenWorkspace(saved, False)
                          Assert.Equal("REL2,REL1", WorkspaceNames(form))
+
+                         ' An SCD header moves with the CIDs under it.
+                         Dim mgr As New SCLManager(BEST61850Shell.App.Instance)
+                         mgr.SetWorkspaceCID(Path.Combine(Data, "REL1.cid"))
+                         Assert.NotNull(mgr.SetWorkspaceSCD(Path.Combine(Data, "Station.scd")))
+                         Assert.True(mgr.SaveWorkspace(saved, New List(Of TreeNodePosition)))
+                         controller.OpenWorkspace(saved, False)
+                         Assert.Equal("REL1,Station", WorkspaceNames(form))
+                         Dim scdAt As Point = RowOf(tree, "Station")
+                         controller.WorkspaceMouseDown(New MouseEventArgs(MouseButtons.Left, 1, scdAt.X, scdAt.Y, 0))
+                         dropAt = tree.PointToScreen(RowOf(tree, "REL1"))
+                         ' A header moved without its CIDs is read as a CID, and the error box says so.
+                         Answer("Error", "OK")
+                         controller.MoveWorkspaceNode(tree, New DragEventArgs(New DataObject("x"), 0, dropAt.X, dropAt.Y, DragDropEffects.All, DragDropEffects.Move))
+                         For Each reopen As Boolean In {False, True}
+                             If reopen Then
+                                 Assert.True(controller.SaveWorkspace(False))
+                                 controller.OpenWorkspace(saved, False)
+                             End If
+                             Assert.Equal("Station,REL1", WorkspaceNames(form))
+                             Assert.Equal("REL1,REL2", String.Join(",", Names(tree.Nodes(0).Nodes(0).Nodes)))
+                         Next
                      End Sub)
         File.Delete(saved)
     End Sub
