@@ -350,10 +350,17 @@ Partial Public Class MainFormController
     ' node must exist.
     Dim nodeIndex As Integer = If(destinationNode Is Nothing, treeL.GetNodeIndex(treeL.Nodes(1).Nodes.LastNode), treeL.GetNodeIndex(destinationNode))
 
-    ' 1) Append new node with dragged node's data
+    ' 1) Append new node with dragged node's data, and a copy of each child (the CIDs of an
+    ' SCD template)
     Dim newNode As TreeListNode = treeL.AppendNode("Temp", _currentDraggingNode.ParentNode)
     For i As Integer = 0 To treeL.Columns.Count - 1
       newNode.SetValue(i, _currentDraggingNode.GetValue(i))
+    Next
+    For Each child As TreeListNode In _currentDraggingNode.Nodes
+      Dim newChild As TreeListNode = treeL.AppendNode("Temp", newNode)
+      For i As Integer = 0 To treeL.Columns.Count - 1
+        newChild.SetValue(i, child.GetValue(i))
+      Next
     Next
 
     ' 2) Delete old node

@@ -149,6 +149,20 @@ Public Class TemplateJobTests
                 controller.MoveTemplateNode(tree, New DragEventArgs(New DataObject(), 0, target.X, target.Y, DragDropEffects.All, DragDropEffects.Move))
                 controller.RefreshTemplateNodes()
                 Assert.Equal({second, first}, user())
+                ' An SCD template moves with the CIDs under it.
+                Dim scd = first & "s"
+                Assert.NotNull(controller.SCLManager.SetWorkspaceSCD(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Station.scd")))
+                Assert.True(controller.SCLManager.SaveSCDTemplate("Station", scd, True))
+                controller.RefreshTemplateNodes()
+                p = PointOf(tree, NodeNamed(tree.Nodes(1).Nodes, scd))
+                controller.TemplatesMouseDown(New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0))
+                target = tree.PointToScreen(PointOf(tree, NodeNamed(tree.Nodes(1).Nodes, second)))
+                controller.MoveTemplateNode(tree, New DragEventArgs(New DataObject(), 0, target.X, target.Y, DragDropEffects.All, DragDropEffects.Move))
+                Assert.Equal({"REL1", "REL2"}, Names(NodeNamed(tree.Nodes(1).Nodes, scd).Nodes))
+                Dim moved = Names(tree.Nodes(1).Nodes)
+                controller.RefreshTemplateNodes()
+                Assert.Equal(moved, Names(tree.Nodes(1).Nodes))
+                Assert.True(controller.SCLManager.RemoveSCD(scd, SCLManager.IEDType.Template))
 
                 ' Add To Workspace from a user template.
                 Dim added = controller.CopyCIDTemplateToWorkspace(NodeNamed(tree.Nodes(1).Nodes, second))
