@@ -275,8 +275,8 @@ Public Class Best61850DB
                             ' exactly once. updatedRows then holds the result of the last child
                             ' update, and that result decides success for the group.
                             If (updatedRows = 1) Then
-                                cmd.CommandText = String.Format("SELECT ID FROM TemplateSCD WHERE Name = '{0}'", FixString(node.DisplayName))
-                                Using dr As SqlCeDataReader = cmd.ExecuteReader()
+                                ' Its own command, because cmd runs the updates while this reader is open.
+                                Using idCmd As New SqlCeCommand(String.Format("SELECT ID FROM TemplateSCD WHERE Name = '{0}'", FixString(node.DisplayName)), conn), dr As SqlCeDataReader = idCmd.ExecuteReader()
                                     If dr.Read() Then
                                         For Each cidTemplate As TreeNodePosition In node.SubNodes
                                             cmd.CommandText = String.Format("UPDATE TemplateCID SET TreePosition = {0} WHERE Name = '{1}' AND TemplateSCDID = '{2}'", cidTemplate.TreePosition, FixString(cidTemplate.DisplayName), dr("ID").ToString())
