@@ -323,12 +323,7 @@ Partial Public Class MainFormController
     For i As Integer = 0 To treeL.Columns.Count - 1
       newNode.SetValue(i, _currentDraggingNode.GetValue(i))
     Next
-    For Each child As TreeListNode In _currentDraggingNode.Nodes
-      Dim newChild As TreeListNode = treeL.AppendNode("Temp", newNode)
-      For i As Integer = 0 To treeL.Columns.Count - 1
-        newChild.SetValue(i, child.GetValue(i))
-      Next
-    Next
+    CopyChildNodes(treeL, _currentDraggingNode, newNode)
 
     ' 2) Delete old node
     treeL.Nodes.Remove(_currentDraggingNode)
@@ -356,12 +351,7 @@ Partial Public Class MainFormController
     For i As Integer = 0 To treeL.Columns.Count - 1
       newNode.SetValue(i, _currentDraggingNode.GetValue(i))
     Next
-    For Each child As TreeListNode In _currentDraggingNode.Nodes
-      Dim newChild As TreeListNode = treeL.AppendNode("Temp", newNode)
-      For i As Integer = 0 To treeL.Columns.Count - 1
-        newChild.SetValue(i, child.GetValue(i))
-      Next
-    Next
+    CopyChildNodes(treeL, _currentDraggingNode, newNode)
 
     ' 2) Delete old node
     treeL.Nodes.Remove(_currentDraggingNode)
@@ -373,6 +363,16 @@ Partial Public Class MainFormController
 
     'Update Templates Order information
     UpdateDBTemplateOrder()
+  End Sub
+
+  ' Gives toNode a child with the column values of each child of fromNode.
+  Private Sub CopyChildNodes(treeL As TreeList, fromNode As TreeListNode, toNode As TreeListNode)
+    For Each child As TreeListNode In fromNode.Nodes
+      Dim newChild As TreeListNode = treeL.AppendNode("Temp", toNode)
+      For i As Integer = 0 To treeL.Columns.Count - 1
+        newChild.SetValue(i, child.GetValue(i))
+      Next
+    Next
   End Sub
 
 #End Region
